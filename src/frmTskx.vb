@@ -1,0 +1,3 @@
+Partial Class frmTskx
+
+End Class

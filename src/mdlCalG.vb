@@ -1,0 +1,7 @@
+Module mdlCalG
+
+#Region " その他関数"
+
+#End Region
+
+End Module
