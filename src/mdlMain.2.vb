@@ -29,18 +29,11 @@ Public Enum RetCodex
     Err999_Invalid_Password
 End Enum
 
-Module mdlMain
+Partial Module mdlMain
 
     '最初のHHA204.VBから移行されてないフォーム 2014-04-06
     '残っているmodul及び条件コンパイルなどは以下のプロシージャを使用
     Public frmBL As New frmBLx
-    Public frmPr As New frmPrx
-
-    ''' <summary>
-    ''' Msg205 stores a fresh MsgWindow here after each dialog, so an older reference points at a
-    ''' hidden window.
-    ''' </summary>
-    Public frmMsg As New MsgWindow  'MsgWindow クラスからのインスタンスとして設定（要チェックVB204Elvara205）
     Public frmIni As New frmIni
 
     Public DbErrF As Boolean = False '初期化プリントスーパーバージョン対応
@@ -68,17 +61,5 @@ Module mdlMain
 #End Region
 #End Region
 
-#Region "Acc_TempStructから"
-    'Elvara202 acc_temp folder Accの表示名称追加に伴い処理追加 2008-07-04
-    'Fd_accについての表示及び入力設定
-    Public Structure AccTempStrct
-        ''' <summary>
-        ''' TempRecDt is Nothing until ReDim'd. TRecSelect is a Byte, so it holds 0 to 255.
-        ''' </summary>
-        Dim TempRecDt() As TmprcStrct
-        Dim TRecSelect As Byte
-    End Structure
-
-#End Region
 
 End Module

@@ -8,7 +8,7 @@ Imports Velrodex.Module1
 ''' colours. Most routines here read or write the module-level variables below, so the order in
 ''' which they are called matters.
 ''' </summary>
-Module mdlMain
+Partial Module mdlMain
   '***********************************************************************
   '           ひとりで使うかんたん家計簿  HhafMain用モジュール
   '***********************************************************************
@@ -2707,6 +2707,8 @@ NoSetting:
     Dim ShopName As String
     Dim InMoney As Integer
     Dim OutMoney As Integer
+    Dim TempRecDt() As TmprcStrct
+    Dim TRecSelect As Byte
   End Structure
 
   '----------------------------------------------------------------------------

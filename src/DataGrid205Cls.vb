@@ -1,0 +1,2 @@
+Public Class DataGrid205Cls
+End Class

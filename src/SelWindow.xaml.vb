@@ -1,0 +1,2 @@
+Public Class SelWindow
+End Class

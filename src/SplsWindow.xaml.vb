@@ -1,0 +1,2 @@
+Public Class SplsWindow
+End Class
