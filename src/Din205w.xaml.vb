@@ -46,6 +46,15 @@ Public Class DinWindow
         FormHeight = Me.Height
     End Sub
 
+    ''' <summary>
+    ''' Closing is cancelled and the window only hidden, so the same instance can be shown again.
+    ''' </summary>
+    Private Sub DinWindow_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
+        e.Cancel = True
+        CancelF = True
+        Me.Hide()
+    End Sub
+
     Private Sub frmDIN_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
     End Sub
 

@@ -3878,7 +3878,7 @@ Partial Public Class MainWindow
 
     Private Sub cboShop_PreviewMouseRightButtonUp(ByVal sender As Object, ByVal e As MouseButtonEventArgs) Handles cboShop.PreviewMouseRightButtonUp
         e.Handled = True
-        TblDel(cboBrkDn, 2, InOutF, Brec)
+        TblDel(cboShop, 2, InOutF, Brec)
     End Sub
 
     Private Sub cmdZoomIn_Click(sender As Object, e As RoutedEventArgs) Handles cmdZoomIn.Click

@@ -900,13 +900,13 @@ OpenFileErr:                        'error
     dspath = DataAccPath
     db2path = BkUpAccPath
 
+    '----------------------------------< パスとファイル名の分離 >-------------------- 06/01/2013
+    GetPathFile(DataFile, args, argfile)
+
     If flag = 0 Then                                        'ファイルの作成が正常に終了している時
       '----------------------------------------------------------------------------------------------------------------------
       '                                   ファイル更新に伴うバックアップファイルの更新処理
       '----------------------------------------------------------------------------------------------------------------------
-
-      '----------------------------------< パスとファイル名の分離 >-------------------- 06/01/2013
-      GetPathFile(DataFile, args, argfile)
 
       RetVal = CopySub(argfile, dspath, db2path, 0, "")       'データベースクラスに修正 07/06/2011 
 
@@ -1771,8 +1771,8 @@ NoSetting:
                                Optional ByVal WriteF As Boolean = True) As Short
     ' Appends dt at the next rank of one table. With flag 0 (item table), nm is the direction 0/1
     ' and the name goes into the slot ItemId names at that rank. With flag 1 (breakdown) or any
-    ' other value (shop), nm is the combined item number and the name goes into nam at the new
-    ' RegQ. There is no capacity check here, so callers must test first, as CheckItemNameAcc does.
+    ' other value (shop), nm is the combined item number and the name goes into the nam slot that
+    ' ID names at the new RegQ. There is no capacity check here, so callers must test first, as CheckItemNameAcc does.
     ' Returns the write result, or 0 when WriteF is False.
     Dim tblq As Short, RetVal As Short
 
@@ -1791,7 +1791,7 @@ NoSetting:
       tblq = tblq + 1                                     '内訳名数の追加
       BrkDnDt(nm - 1).RegQ = tblq   '項目内内訳名データ数の修正
 
-      BrkDnDt(nm - 1).nam(tblq - 1) = dt                  ' 追加データをテーブルにセット
+      BrkDnDt(nm - 1).nam(BrkDnDt(nm - 1).ID(tblq - 1) - 1) = dt ' 追加データをテーブルにセット
 
       If WriteF Then
         RetVal = BrkDnWrite(TbBrkDnFile, nm, BrkDnDt)        'テーブルファイルの更新 
@@ -1801,7 +1801,7 @@ NoSetting:
       tblq = tblq + 1                                     '店名の追加
       ShopDt(nm - 1).RegQ = tblq    '項目内店名データ数の修正
 
-      ShopDt(nm - 1).nam(tblq - 1) = dt                   ' 追加データをテーブルにセット
+      ShopDt(nm - 1).nam(ShopDt(nm - 1).ID(tblq - 1) - 1) = dt ' 追加データをテーブルにセット
 
       If WriteF Then
         RetVal = ShopWrite(TbShopFile, nm, ShopDt)          'テーブルファイルの更新 
@@ -1826,8 +1826,8 @@ NoSetting:
     Dim ItemListN As Short                        'First Cut ID value
 
     ItemNo = box.SelectedIndex                    '削除するテーブル番号をセット
-    ' Nothing is selected.
-    If ItemNo < 0 Then Exit Sub
+    ' Nothing, or （入力なし） at index 0, is selected.
+    If ItemNo < 1 Then Exit Sub
 
     tbcal = RTrim(box.Items(ItemNo))
 
@@ -1861,19 +1861,19 @@ NoSetting:
         .SelectedIndex = IsMin(ItemNo, .Items.Count - 1)  '小さい時のみ-1が初期設定そうでない時はItemNoが指定される
       End With
     End If
+    ' The list's rows follow （入力なし）: from here ItemNo is the table rank and lstT the old RegQ.
+    ItemNo = ItemNo - 1 : lstT = lstT - 1
 
 
     '----------------------------------------------------------------------------------項目名の時
     If BoxFlag = 0 Then
-      ' ItNm is the list position here; GetItemRegNm turns it into the combined item number.
-      i = GetItemRegNm(ItemIo, ItNm)                  '項目名のシーケンシャル番号を取得
+      i = GetItemRegNm(ItemIo, ItemNo)                '項目名のシーケンシャル番号を取得
       Call GetNewBrkDn(BrkDnDt(i - 1))                'ブレークダウン テーブルデータ
       Call GetNewShop(ShopDt(i - 1))                  'ショップ    テーブルデータ
 
       '--------削除時点で空白を圧縮するように 09/19/2011
       'レコードの移管
       ShopBrkNo = ItemId(ItemIo, ItemNo)
-      ' lstT is the row count from before the removal.
       For cnt = ItemNo To lstT - 2
         ItemId(ItemIo, cnt) = ItemId(ItemIo, cnt + 1)
       Next
