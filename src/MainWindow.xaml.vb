@@ -1066,8 +1066,7 @@ Partial Public Class MainWindow
             Next
             ' f is lowered by one before being applied to the first tool button and both zoom
             ' buttons.
-            f = Font205.FontSS
-            f.Size -= 1
+            f = New BaseLib205.FontWPF(Font205.FontSS.FontFamily.Source, Font205.FontSS.Size - 1, Font205.FontSS.Style, Font205.FontSS.Weight)
             BaseLib205.SetFontWPF(.cmdTool(0), f)
             BaseLib205.SetFontWPF(.cmdZoomIn, f)
             BaseLib205.SetFontWPF(.cmdZoomOut, f)
