@@ -2239,6 +2239,8 @@ Partial Public Class MainWindow
             TopY = .GetValue(Canvas.TopProperty)
             LeftX = .GetValue(Canvas.LeftProperty)
         End With
+        ' DG_SetControl takes the grid's coordinates.
+        Dim gPt As Point = GridCanvas.TranslatePoint(New Point(LeftX, TopY), Grid) : LeftX = gPt.X : TopY = gPt.Y
         Grid205.DG_SetControl(Grid, cmdItem, LeftX + txtWd, TopY, -1, txtHt)
 
         With cmdItem
@@ -2259,8 +2261,8 @@ Partial Public Class MainWindow
             End If
 
             ' ***** リストボックス位置セット *****
-            LeftX = cmdItem.GetValue(Canvas.LeftProperty)
-            Grid205.DG_SetControl(Grid, cmb, LeftX + cmdItem.Width, TopY, txtWd, txtHt)
+            cmdItem.UpdateLayout() : LeftX += txtWd
+            Grid205.DG_SetControl(Grid, cmb, LeftX + cmdItem.ActualWidth, TopY, txtWd, txtHt)
 
             With cmb
                 .SelectedIndex = -1
