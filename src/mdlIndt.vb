@@ -328,7 +328,7 @@ Module mdlIndt
                 EdtinF(MX.ItemQ) = True
                 EdtinF(MX.ItemQ + 1) = True
                 Grid205.DG_MatrixSet( _
-                Grid, MX.MaxDataQ, MX.ItemQ + NvColQ, MX.ItName, ToGrid, ColumnWidthList, DS, 25, 31, EdtinF)
+                Grid, MX.MaxDataQ + DummyDataQ, MX.ItemQ + NvColQ, MX.ItName, ToGrid, ColumnWidthList, DS, 25, 31, EdtinF)
 
                 .SelectionMode = DataGridSelectionMode.Single
                 .Visibility = Visibility.Visible
@@ -551,13 +551,12 @@ Module mdlIndt
         ' Result codes match the Msg() index in CheckInData: 2 bad date, 3 before the start date,
         ' 4 bad amount, 5 over the row limit, 6 demo limit, 7 balance adjusted, -1 cancelled.
         Check1 = ToGrid
+        cx = Grid205.DG_GetDataX(col)
+        cy = Grid205.DG_GetDataY(row)
         If cy > IT.MaxOnDataQ Then
             Check1 = 5
             Exit Function
         End If
-
-        cx = Grid205.DG_GetDataX(col)
-        cy = Grid205.DG_GetDataY(row)
 
         Select Case cx
             Case YearNm, MonthNm, DayNm, InMoneyNm, OutMoneyNm, BlncNm
@@ -1031,6 +1030,181 @@ Module mdlIndt
 
     End Sub
 
+    '*******************************************************************************/
+    '機能:NowYear・NowMonth から NowMonthQ か月分のデータを読み込む
+    '     NowYear = NowMonth = 0 の時は最終データ月で終わるブロックを読み、開始年月を書き戻す
+    '引数：情報, データ数, データ, 0=編集用(入力行を残して IT.MaxOnDataQ 件まで) 1=参照用
+    '戻値: 0/正常　1/データ無し　-1/異常
+    '*******************************************************************************/
+    Public Function ElvaraRead(ByRef ElvaraInf As ElvaraInfStrct, ByRef DataQ As Short, ByRef ELVARA() As ElvaraStrct, ByVal flag As Short) As Short
+        Dim yy, mm, II, QQ As Short
+        Dim SumQ, MaxQ As Integer
+        Dim DT As New List(Of ElvaraStrct)
+
+        MaxQ = Integer.MaxValue
+        If flag = 0 Then MaxQ = IT.MaxOnDataQ - 1
+        With ElvaraInf
+            If .NowYear = 0 Then
+                ' 最終月から前へ、開始月まで (最初の１か月は件数にかかわらず読む)
+                yy = .LstYear : mm = .LstMonth
+                For II = 1 To .NowMonthQ
+                    If CmpYrMt(yy, mm, .FstYear, .FstMonth) < 0 Then Exit For
+                    SumQ += .IoInf(yy - .FstYear, mm - 1).DataQ
+                    If II > 1 And SumQ > MaxQ Then Exit For
+                    .NowYear = yy : .NowMonth = mm : QQ = II
+                    AddSubMonth(yy, mm, -1)
+                Next II
+            Else
+                If CmpYrMt(.NowYear, .NowMonth, .FstYear, .FstMonth) < 0 Then .NowYear = .FstYear : .NowMonth = .FstMonth
+                yy = .NowYear : mm = .NowMonth
+                For II = 1 To .NowMonthQ
+                    If CmpYrMt(yy, mm, .LstYear, .LstMonth) > 0 Then Exit For
+                    SumQ += .IoInf(yy - .FstYear, mm - 1).DataQ
+                    If II > 1 And SumQ > MaxQ Then Exit For
+                    QQ = II
+                    AddSubMonth(yy, mm, 1)
+                Next II
+            End If
+            .NowMonthQ = QQ
+
+            yy = .NowYear : mm = .NowMonth
+            For II = 1 To QQ
+                If ElvaraMonthRead(ElvaraInf, yy, mm, DT) < 0 Then Return -1
+                AddSubMonth(yy, mm, 1)
+            Next II
+        End With
+        If DT.Count = 0 Then Return 1
+
+        DataQ = DT.Count
+        ELVARA = DT.ToArray()
+        If flag = 0 Then DataPosF = GetDataPos(ElvaraInf)
+        Return 0
+    End Function
+
+    '*******************************************************************************/
+    '機能:指定年月のデータ(IoInf の DataQ 件)をファイルから読み込みリストに追加
+    '戻値: 0/正常　-1/異常
+    '*******************************************************************************/
+    Private Function ElvaraMonthRead(ByRef ElvaraInf As ElvaraInfStrct, ByVal year As Short, ByVal Mt As Short, ByVal DT As List(Of ElvaraStrct)) As Short
+        Dim RecSum(11) As Short
+        Dim II, StartRec As Integer
+        Dim flnm As Integer = 0
+        Dim YrNm As Short = year - ElvaraInf.FstYear
+        Dim W As New ElvaraStrct
+
+        If ElvaraInf.IoInf(YrNm, Mt - 1).DataQ = 0 Then Return 0
+        For II = 0 To 11
+            RecSum(II) = ElvaraInf.IoInf(YrNm, II).MaxRec
+            If II > 0 Then RecSum(II) += RecSum(II - 1)
+        Next II
+        StartRec = GetStartRecNm(Mt, RecSum)
+        Try
+            flnm = FreeFile()
+            ElvaraBinaryOpen(GetIoFileName(year, ElvaraInf), flnm)
+            For II = 0 To ElvaraInf.IoInf(YrNm, Mt - 1).DataQ - 1
+                ElvaraBinaryRead(flnm, StartRec + II, W)
+                DT.Add(W)
+            Next II
+            FileClose(flnm)
+        Catch ex As System.Exception
+            If flnm <> 0 Then FileClose(flnm)
+            Return -1
+        End Try
+        Return 0
+    End Function
+
+    '*******************************************************************************/
+    '機能:読込みブロックの各月と、その後の新しい月のデータを年別ファイルに書き込み、
+    '     年月情報(IoInf, DataQ, AllDataQ, 開始・最終年月日, YearQ)と情報ファイルを更新
+    '     書込んだ月はすべて読込みブロックに入れる
+    '引数：情報, データ数, データ
+    '戻値: 0/正常　-1/異常(メッセージ表示済み)
+    '*******************************************************************************/
+    Public Function ElvaraWrite(ByRef ElvaraInf As ElvaraInfStrct, ByVal DataQ As Short, ByVal ELVARA() As ElvaraStrct) As Short
+        Dim MD(11) As List(Of ElvaraStrct)
+        Dim RecSum(11) As Short
+        Dim BS, BE, SS As Integer
+        Dim yy, mm, YrNm, WriteQ As Short
+        Dim II, StartRec As Integer
+        Dim flnm As Integer = 0
+        Dim dt As ElvaraStrct
+
+        With ElvaraInf
+            ' 書き込む月の範囲(月通し番号＝年*12+月-1)：読込みブロックとデータの月
+            BS = Integer.MaxValue : BE = -1
+            If .NowYear > 0 Then BS = .NowYear * 12 + .NowMonth - 1 : BE = BS + .NowMonthQ - 1
+            For II = 0 To DataQ - 1
+                If ELVARA(II).Month > 0 Then
+                    SS = ELVARA(II).year * 12 + ELVARA(II).Month - 1
+                    BS = Math.Min(BS, SS) : BE = Math.Max(BE, SS)
+                End If
+            Next II
+            If BE < 0 Then Return 0
+            If .YearQ = 0 Then .FstYear = BS \ 12
+
+            Try
+                For yy = BS \ 12 To BE \ 12
+                    YrNm = yy - .FstYear
+                    ' 範囲外の月はファイルのデータ、範囲内の月は新しいデータで年ファイルを書き直す
+                    For mm = 1 To 12
+                        MD(mm - 1) = New List(Of ElvaraStrct)
+                        SS = yy * 12 + mm - 1
+                        If SS < BS Or SS > BE Then
+                            If ElvaraMonthRead(ElvaraInf, yy, mm, MD(mm - 1)) < 0 Then Throw New System.IO.IOException()
+                        End If
+                    Next mm
+                    For II = 0 To DataQ - 1
+                        If ELVARA(II).year = yy And ELVARA(II).Month > 0 Then MD(ELVARA(II).Month - 1).Add(ELVARA(II))
+                    Next II
+                    ' 月の最大レコード数はデータ数＋終了行以上
+                    For mm = 0 To 11
+                        If .IoInf(YrNm, mm).MaxRec = 0 Then .IoInf(YrNm, mm).MaxRec = FstMaxRec
+                        If MD(mm).Count >= .IoInf(YrNm, mm).MaxRec Then .IoInf(YrNm, mm).MaxRec = MD(mm).Count + FstMaxRec
+                        .IoInf(YrNm, mm).DataQ = MD(mm).Count
+                        RecSum(mm) = .IoInf(YrNm, mm).MaxRec
+                        If mm > 0 Then RecSum(mm) += RecSum(mm - 1)
+                    Next mm
+
+                    If ElvaraWriteFileOpen(ElvaraInf, yy, ElvaraRecLen, flnm) < 0 Then Throw New System.IO.IOException()
+                    For mm = 1 To 12
+                        StartRec = GetStartRecNm(mm, RecSum)
+                        For II = 0 To MD(mm - 1).Count - 1
+                            dt = MD(mm - 1)(II)
+                            ElvaraBinaryWrite(flnm, StartRec + II, dt)
+                        Next II
+                        ClearMonthLatter(StartRec + MD(mm - 1).Count, StartRec + .IoInf(YrNm, mm - 1).MaxRec - 1, flnm)
+                    Next mm
+                    FileClose(flnm)
+                    flnm = 0
+                    If ElvaraInfWrite(ElvaraInf, YrNm + 1) Then Return -1
+                Next yy
+
+                ' 年別データ数・総数・開始/最終年月日を数え直す
+                .AllDataQ = 0
+                WriteQ = 0
+                For yy = .FstYear To Math.Max(.LstYear, BE \ 12)
+                    ElvaraInfSub(yy, WriteQ, ElvaraInf)
+                Next yy
+                If WriteQ > 0 Then
+                    .YearQ = .LstYear - .FstYear + 1
+                    MD(0) = New List(Of ElvaraStrct)
+                    If ElvaraMonthRead(ElvaraInf, .FstYear, .FstMonth, MD(0)) < 0 Then Throw New System.IO.IOException()
+                    .FstDay = MD(0)(0).day
+                    MD(0).Clear()
+                    If ElvaraMonthRead(ElvaraInf, .LstYear, .LstMonth, MD(0)) < 0 Then Throw New System.IO.IOException()
+                    .LstDay = MD(0)(MD(0).Count - 1).day
+                End If
+            Catch ex As System.Exception
+                If flnm <> 0 Then FileClose(flnm)
+                frmMsg.MsgOK("入出金ﾃﾞｰﾀの書込みに失敗しました。", "入出金データの書込み", Nothing, 0, 0)
+                Return -1
+            End Try
+
+            .NowYear = BS \ 12 : .NowMonth = BS Mod 12 + 1 : .NowMonthQ = BE - BS + 1
+        End With
+        Return 0
+    End Function
+
     Public Sub ElvaraConv(ByVal file As String, ByVal file2 As String)
     End Sub
     Public Function GetIoFileName(ByVal year As Short, ByVal ElvaraInf As ElvaraInfStrct) As String
@@ -1234,6 +1408,29 @@ K222:
         End Try
 
     End Function
+
+    '*******************************************************************************/
+    '機能:指定年の月別データ数から年データ数を求め総数に加える
+    '     データのある最初の年は開始月、データのある年は最終年月を設定し WriteQ に数える
+    '*******************************************************************************/
+    Public Sub ElvaraInfSub(ByVal year As Short, ByRef WriteQ As Short, ByRef ElvaraInf As ElvaraInfStrct)
+        Dim Mt As Short
+        Dim YrNm As Short = year - ElvaraInf.FstYear
+
+        With ElvaraInf
+            .DataQ(YrNm) = 0
+            For Mt = 1 To 12
+                If .IoInf(YrNm, Mt - 1).DataQ > 0 Then
+                    If WriteQ = 0 And .DataQ(YrNm) = 0 Then .FstMonth = Mt
+                    .LstYear = year
+                    .LstMonth = Mt
+                    .DataQ(YrNm) += .IoInf(YrNm, Mt - 1).DataQ
+                End If
+            Next Mt
+            .AllDataQ += .DataQ(YrNm)
+            If .DataQ(YrNm) > 0 Then WriteQ += 1
+        End With
+    End Sub
 #End Region
 
     ''' <summary>
@@ -1725,6 +1922,7 @@ K222:
 
         If InDtChngF Then
             Call GetAllInData(NowDtQ, ELVARA)
+            If NowDtQ = 0 Then NowDtQ = 1
             JJ = ElvaraWrite(ElvaraInf, NowDtQ, ELVARA)
 
             If JJ Then
@@ -1754,6 +1952,139 @@ K222:
         End If
     End Function
 #End Region
+
+    '*******************************************************************************/
+    '機能:読込みブロックを保存し、次(1)・前(-1)・指定年月から(0)のブロックを読み込み、
+    '     グリッドと日付表示を入れ替える
+    '戻値: スクロール先のグリッド行　-1/読込みなし
+    '*******************************************************************************/
+    Public Function ChangeElvara(ByVal flag As Short, ByVal year As Short, ByVal Month As Short) As Short
+        Dim yy, mm, QQ, RR As Short
+        Dim SvYear, SvMonth, SvMonthQ As Short
+        Dim DtQ As Short
+        Dim SumQ As Integer
+        Dim DT() As ElvaraStrct = Nothing
+        Dim Grid As DataGrid
+
+        If ElvaraNowSave(0) Then Return -1
+        With ElvaraInf
+            SvYear = .NowYear : SvMonth = .NowMonth : SvMonthQ = .NowMonthQ
+            yy = .NowYear : mm = .NowMonth
+            QQ = FstNowMonthQ
+            Select Case flag
+                Case 1
+                    AddSubMonth(yy, mm, .NowMonthQ)
+                Case -1
+                    ' 今のブロックの前月から前へ、開始月まで・入る件数まで数える (最初の１か月は必ず)
+                    QQ = 0
+                    Do While QQ < FstNowMonthQ
+                        AddSubMonth(yy, mm, -1)
+                        If CmpYrMt(yy, mm, .FstYear, .FstMonth) < 0 Then Exit Do
+                        SumQ += .IoInf(yy - .FstYear, mm - 1).DataQ
+                        If QQ > 0 And SumQ > IT.MaxOnDataQ - 1 Then Exit Do
+                        QQ += 1
+                    Loop
+                    yy = .NowYear : mm = .NowMonth
+                    AddSubMonth(yy, mm, -QQ)
+                Case Else
+                    yy = year : mm = Month
+            End Select
+            .NowYear = yy : .NowMonth = mm : .NowMonthQ = QQ
+            RR = -1
+            If QQ > 0 Then RR = ElvaraRead(ElvaraInf, DtQ, DT, 0)
+            If RR = 0 And DtQ + 1 > IT.MaxOnDataQ Then
+                ElvaraReadOverErr()
+                RR = -1
+            End If
+            If RR <> 0 Then
+                .NowYear = SvYear : .NowMonth = SvMonth : .NowMonthQ = SvMonthQ
+                DataPosF = GetDataPos(ElvaraInf)
+                Return -1
+            End If
+        End With
+
+        NowDtQ = DtQ
+        ELVARA = DT
+        MX.DataQ = NowDtQ
+        RegDateOn()
+        DspDateSet(ELVARA(0).year, ELVARA(0).Month, ELVARA(0).day, ELVARA(NowDtQ - 1).year, ELVARA(NowDtQ - 1).Month, ELVARA(NowDtQ - 1).day)
+        DspDateOn()
+        Grid = frmMain.dGrid
+        Grid.Visibility = Visibility.Hidden
+        Call SetGridData(NowDtQ, ELVARA, True)
+        Grid.Visibility = Visibility.Visible
+        Grid = Nothing
+
+        ' 前のブロックは最終行、それ以外は先頭行
+        If flag = -1 Then Return Grid205.DG_GetRowNm(NowDtQ)
+        Return Grid205.DG_GetRowNm(1)
+    End Function
+
+    '*******************************************************************************/
+    '機能:開始日付の変更　新しい開始日より前のデータを消し、その日の初期残高(それまでの残高)
+    '     から始まる家計簿に書き直して読み直す
+    '戻値: 0/正常・中止　-1/異常
+    '*******************************************************************************/
+    Public Function InDtRestart(ByRef ElvaraInf As ElvaraInfStrct) As Short
+        Dim InDate As String = ""
+        Dim SS As String
+        Dim yy, mm, dd, DtQ, NwQ, OldYear As Short
+        Dim II As Integer
+        Dim Blnc As Integer
+        Dim DT() As ElvaraStrct = Nothing
+        Dim NW() As ElvaraStrct
+
+        With ElvaraInf
+            SS = Format(.FstYear, "0000") & "/" & Format(.FstMonth, "00") & "/" & Format(.FstDay, "00")
+            If frmDin.DateInYMD("新しい開始日付を入力してください。", SS, InDate) <> 0 Then Return 0
+            SS = "開始日付を " & InDate & " に変更します。" & vbCrLf & _
+                 "この日付より前のデータは削除されます。" & vbCrLf & "よろしいですか？"
+            If frmMsg.MsgYesNo(SS, "開始日付の変更", Nothing, 0, 0, 0) <> 0 Then Return 0
+            yy = Val(Left(InDate, 4))
+            mm = Val(Mid(InDate, 6, 2))
+            dd = Val(Right(InDate, 2))
+
+            ' 全データを読み、開始日以後のデータとその前日までの残高を取り出す
+            .NowYear = .FstYear : .NowMonth = .FstMonth
+            .NowMonthQ = (.LstYear - .FstYear) * 12 + .LstMonth - .FstMonth + 1
+            If ElvaraRead(ElvaraInf, DtQ, DT, 1) <> 0 Then Return -1
+            ReDim NW(DtQ)
+            NwQ = 1
+            Blnc = DT(DtQ - 1).Blnc
+            For II = 0 To DtQ - 1
+                If CmpYrMtDy(DT(II).year, DT(II).Month, DT(II).day, yy, mm, dd) >= 0 Then
+                    If NwQ = 1 Then Blnc = DT(II).Blnc - DT(II).InMoney + DT(II).OutMoney
+                    If RTrim(DT(II).Item) <> "初期残高" Or DT(II).InMoney <> 0 Or DT(II).OutMoney <> 0 Then
+                        NW(NwQ) = DT(II)
+                        NwQ += 1
+                    End If
+                End If
+            Next II
+            ElvaraClr(NW(0))
+            NW(0).year = yy
+            NW(0).Month = mm
+            NW(0).day = dd
+            NW(0).Item = "初期残高"
+            NW(0).Blnc = Blnc
+
+            ' 新しい開始年から書き直してから、それより前の年のファイルを消す
+            OldYear = .FstYear
+            .Initialize()
+            .YearQ = 0 : .NowYear = 0 : .NowMonth = 0
+            If ElvaraWrite(ElvaraInf, NwQ, NW) Then Return -1
+            For II = OldYear To yy - 1
+                System.IO.File.Delete(GetIoFileName(II, ElvaraInf))
+                System.IO.File.Delete(.InfHead & Format(II, "0000") & .InfPrim)
+            Next II
+
+            If GetElvaraInf(ElvaraInf) <> 0 Then Return -1
+            .NowYear = 0 : .NowMonth = 0 : .NowMonthQ = FstNowMonthQ
+            If ElvaraRead(ElvaraInf, NowDtQ, ELVARA, 0) <> 0 Then Return -1
+        End With
+        InDtChngF = False
+        AccLink.ElvaraInf(AccNm) = ElvaraInf
+        Return 0
+    End Function
 
     ''' <summary>
     ''' Handles a shift of any size in either direction. For example, 2023/11 + 3 gives 2024/02, and
@@ -1797,7 +2128,7 @@ K222:
     End Function
     Public Function CmpYrMtDy(ByVal y1 As Short, ByVal M1 As Short, ByVal d1 As Short, ByVal y2 As Short, ByVal M2 As Short, ByVal d2 As Short) As Short
         Dim Ymd1, Ymd2 As Integer
-        Const Base As Short = 100 * 12
+        Const Base As Integer = 100 * 12
 
         Ymd1 = y1 * Base + M1 * 100 + d1
         Ymd2 = y2 * Base + M2 * 100 + d2

@@ -1,0 +1,168 @@
+Imports System.Reflection
+Imports Xunit
+
+''' <summary>
+''' 家計簿ファイルの形式: Io&lt;yyyy&gt;.usr は 108 バイトのレコード (年・月・日 各2, 項目20, 内訳40, 店名30 は
+''' Shift-JIS, 入金・出金・残高 各4)、Inf&lt;yyyy&gt;.usr は月別の IoInfStrct (10 バイト) 12 件。
+''' mdlMain に触れるメソッド (ElvaraInfWrite, ClearMonthLatter など) は Mono では読み込めないので、触れない部分を確かめる。
+''' VB のファイル番号は開いたアセンブリごとなので、mdlIndt が開いた番号はテストからは閉じられない: 番号はテストごとに別にする。
+''' Mono の FilePut/FileGet は文字列を現在のカルチャの ANSI コードページで読み書きするので ja-JP (932) にする。
+''' </summary>
+Public Class ElvaraFileTests
+    Implements IDisposable
+
+    Private ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ElvaraFileTests_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly OldCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+    Private Shared ReadOnly Sjis As Text.Encoding = Text.Encoding.GetEncoding(932)
+
+    Public Sub New()
+        IO.Directory.CreateDirectory(Dir)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("ja-JP")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Threading.Thread.CurrentThread.CurrentCulture = OldCulture
+        IO.Directory.Delete(Dir, True)
+    End Sub
+
+    Private Function NewInf() As ElvaraInfStrct
+        Dim inf As New ElvaraInfStrct
+        inf.Initialize()
+        inf.IoHead = IO.Path.Combine(Dir, "Io")
+        inf.IoPrim = ".usr"
+        inf.InfHead = IO.Path.Combine(Dir, "Inf")
+        inf.InfPrim = ".usr"
+        inf.FstYear = 2024
+        Return inf
+    End Function
+
+    ''' <summary>1 レコード 108 バイトをテスト側で組み立てる。</summary>
+    Private Shared Function RecBytes(ByVal y As Short, ByVal m As Short, ByVal d As Short, ByVal item As String, ByVal outM As Integer, ByVal blnc As Integer) As Byte()
+        Dim ms As New IO.MemoryStream
+        Dim w As New IO.BinaryWriter(ms)
+        w.Write(y) : w.Write(m) : w.Write(d)
+        w.Write(Sjis.GetBytes(item.PadRight(20 - (Sjis.GetByteCount(item) - item.Length))))
+        w.Write(Sjis.GetBytes(New String(" "c, 40)))
+        w.Write(Sjis.GetBytes("東京店" & New String(" "c, 24)))
+        w.Write(0) : w.Write(outM) : w.Write(blnc)
+        Return ms.ToArray()
+    End Function
+
+    Private Shared Function Indt(ByVal name As String, ByVal ParamArray args() As Object) As Object
+        Dim t As Type = GetType(ElvaraStrct).Assembly.GetType("Velrodex.mdlIndt")
+        Return t.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args)
+    End Function
+
+    <Fact>
+    Public Sub BinaryRecord_ReadsTheByteLayoutAndCountsWholeRecords()
+        Dim f As String = IO.Path.Combine(Dir, "Io2024.usr")
+        Dim bytes As New List(Of Byte)(New Byte(107) {})
+        bytes.AddRange(RecBytes(2024, 11, 3, "食費", 1280, 98720))
+        bytes.AddRange(New Byte(49) {})                                 '端数のレコードは数えない
+        IO.File.WriteAllBytes(f, bytes.ToArray())
+
+        Dim e As New ElvaraStrct
+        Assert.Equal(2, ElvaraBinaryOpen(f, 201))
+        ElvaraBinaryRead(201, 2, e)
+        Assert.Equal(New Short() {2024, 11, 3}, New Short() {e.year, e.Month, e.day})
+        Assert.Equal("食費" & New String(" "c, 16), e.Item)
+        Assert.Equal(New String(" "c, 40), e.BrkDn)
+        Assert.Equal("東京店" & New String(" "c, 24), e.ShopName)
+        Assert.Equal(New Integer() {0, 1280, 98720}, New Integer() {e.InMoney, e.OutMoney, e.Blnc})
+    End Sub
+
+    <Fact>
+    Public Sub BinaryRecord_WriteThenReadKeepsEachRecordAndCutsJapaneseText()
+        Dim f As String = IO.Path.Combine(Dir, "Io2025.usr")
+        Dim a As New ElvaraStrct
+        a.year = 2025 : a.Month = 1 : a.day = 31
+        a.Item = "給与" : a.BrkDn = "とても長い内訳の文字列は四十バイトで切られて残りは捨てられます" : a.ShopName = "株式会社テスト"
+        a.InMoney = 250000 : a.Blnc = 348720
+        Dim z As New ElvaraStrct
+        z.year = 9999 : z.Item = "" : z.BrkDn = "" : z.ShopName = ""
+        Dim b As New ElvaraStrct
+
+        ElvaraBinaryOpen(f, 202)
+        ElvaraBinaryWrite(202, 3, z)
+        ElvaraBinaryWrite(202, 2, a)
+        ElvaraBinaryRead(202, 2, b)
+        Assert.Equal(New Short() {2025, 1, 31}, New Short() {b.year, b.Month, b.day})
+        Assert.Equal("給与" & New String(" "c, 16), b.Item)
+        Assert.Equal(BaseLib205.LeftAsc(a.BrkDn, 40), b.BrkDn)
+        Assert.Equal(40, BaseLib205.LenAsc(b.BrkDn))
+        Assert.Equal(BaseLib205.LeftAsc("株式会社テスト", 30), b.ShopName)
+        Assert.Equal(New Integer() {250000, 0, 348720}, New Integer() {b.InMoney, b.OutMoney, b.Blnc})
+        ElvaraBinaryRead(202, 3, b)
+        Assert.Equal(9999S, b.year)
+        Assert.Equal(New String(" "c, 20), b.Item)
+    End Sub
+
+    <Fact>
+    Public Sub MonthStartsAfterTheSlotsOfTheMonthsBeforeIt()
+        Dim sums() As Short = {500, 1000, 1600}
+        Assert.Equal(1, CInt(Indt("GetStartRecNm", 1S, sums)))
+        Assert.Equal(501, CInt(Indt("GetStartRecNm", 2S, sums)))
+        Assert.Equal(1601, CInt(Indt("GetStartRecNm", 4S, sums)))
+    End Sub
+
+    <Fact>
+    Public Sub MonthReadTakesDataQRecordsFromTheMonthStart()
+        Dim inf As ElvaraInfStrct = NewInf()
+        For m As Integer = 0 To 11
+            inf.IoInf(0, m).MaxRec = 3
+        Next
+        inf.IoInf(0, 0).MaxRec = 4
+        inf.IoInf(0, 1).DataQ = 2
+        Dim recs As New List(Of Byte)
+        recs.AddRange(RecBytes(2024, 1, 9, "前の月", 1, 1))
+        recs.AddRange(RecBytes(8888, 0, 0, "", 0, 0))
+        recs.AddRange(RecBytes(8888, 0, 0, "", 0, 0))
+        recs.AddRange(RecBytes(9999, 0, 0, "", 0, 0))
+        recs.AddRange(RecBytes(2024, 2, 1, "家賃", 80000, 20000))      '2 月は 5 件目から
+        recs.AddRange(RecBytes(2024, 2, 9, "電気代", 5000, 15000))
+        recs.AddRange(RecBytes(9999, 0, 0, "", 0, 0))
+        IO.File.WriteAllBytes(GetIoFileName(2024, inf), recs.ToArray())
+
+        Dim got As New List(Of ElvaraStrct)
+        Assert.Equal(0, CInt(Indt("ElvaraMonthRead", inf, 2024S, 2S, got)))
+        Assert.Equal(2, got.Count)
+        Assert.Equal("家賃", RTrim(got(0).Item))
+        Assert.Equal(15000, got(1).Blnc)
+        Assert.Equal(0, CInt(Indt("ElvaraMonthRead", inf, 2024S, 3S, got)))   'データ数 0 の月は読まない
+        Assert.Equal(2, got.Count)
+    End Sub
+
+    <Fact>
+    Public Sub InfFile_ReadsTwelveMonthRecordsOfTenBytes()
+        Dim ms As New IO.MemoryStream
+        Dim w As New IO.BinaryWriter(ms)
+        For m As Short = 1 To 12
+            w.Write(CShort(500 + m)) : w.Write(CShort(m * 2)) : w.Write(0S) : w.Write(0S) : w.Write(0S)
+        Next
+        IO.File.WriteAllBytes(IO.Path.Combine(Dir, "Inf2025.usr"), ms.ToArray())
+
+        Dim inf As ElvaraInfStrct = NewInf()
+        Assert.Equal(0, CInt(ElvaraInfRead(inf, 2)))                   '2 年目 = 2025 年
+        Assert.Equal(New Short() {501, 2}, New Short() {inf.IoInf(1, 0).MaxRec, inf.IoInf(1, 0).DataQ})
+        Assert.Equal(New Short() {512, 24}, New Short() {inf.IoInf(1, 11).MaxRec, inf.IoInf(1, 11).DataQ})
+        Assert.Equal(1, CInt(ElvaraInfRead(inf, 1)))                   '2024 年の情報ファイルは無い
+    End Sub
+
+    <Fact>
+    Public Sub InfSub_CountsYearsAndSetsFirstAndLastMonths()
+        Dim inf As ElvaraInfStrct = NewInf()
+        Dim writeQ As Short = 0
+        inf.IoInf(0, 10).DataQ = 4
+        inf.IoInf(0, 11).DataQ = 6
+        inf.IoInf(2, 0).DataQ = 5
+        For y As Short = 2024 To 2026
+            ElvaraInfSub(y, writeQ, inf)
+        Next
+        Assert.Equal(2S, writeQ)
+        Assert.Equal(New Short() {10, 0, 5}, New Short() {inf.DataQ(0), inf.DataQ(1), inf.DataQ(2)})
+        Assert.Equal(15S, inf.AllDataQ)
+        Assert.Equal(11S, inf.FstMonth)
+        Assert.Equal(New Short() {2026, 1}, New Short() {inf.LstYear, inf.LstMonth})
+    End Sub
+
+End Class
