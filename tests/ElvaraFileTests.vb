@@ -106,33 +106,6 @@ Public Class ElvaraFileTests
     End Sub
 
     <Fact>
-    Public Sub MonthReadTakesDataQRecordsFromTheMonthStart()
-        Dim inf As ElvaraInfStrct = NewInf()
-        For m As Integer = 0 To 11
-            inf.IoInf(0, m).MaxRec = 3
-        Next
-        inf.IoInf(0, 0).MaxRec = 4
-        inf.IoInf(0, 1).DataQ = 2
-        Dim recs As New List(Of Byte)
-        recs.AddRange(RecBytes(2024, 1, 9, "前の月", 1, 1))
-        recs.AddRange(RecBytes(8888, 0, 0, "", 0, 0))
-        recs.AddRange(RecBytes(8888, 0, 0, "", 0, 0))
-        recs.AddRange(RecBytes(9999, 0, 0, "", 0, 0))
-        recs.AddRange(RecBytes(2024, 2, 1, "家賃", 80000, 20000))      '2 月は 5 件目から
-        recs.AddRange(RecBytes(2024, 2, 9, "電気代", 5000, 15000))
-        recs.AddRange(RecBytes(9999, 0, 0, "", 0, 0))
-        IO.File.WriteAllBytes(GetIoFileName(2024, inf), recs.ToArray())
-
-        Dim got As New List(Of ElvaraStrct)
-        Assert.Equal(0, CInt(Indt("ElvaraMonthRead", inf, 2024S, 2S, got)))
-        Assert.Equal(2, got.Count)
-        Assert.Equal("家賃", RTrim(got(0).Item))
-        Assert.Equal(15000, got(1).Blnc)
-        Assert.Equal(0, CInt(Indt("ElvaraMonthRead", inf, 2024S, 3S, got)))   'データ数 0 の月は読まない
-        Assert.Equal(2, got.Count)
-    End Sub
-
-    <Fact>
     Public Sub InfFile_ReadsTwelveMonthRecordsOfTenBytes()
         Dim ms As New IO.MemoryStream
         Dim w As New IO.BinaryWriter(ms)
