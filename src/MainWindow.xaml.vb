@@ -100,7 +100,7 @@ Partial Public Class MainWindow
     Public GridDispLineQ As Integer = -1
 
     ' *** 文字セット・色セット関連 ***
-    Public MainZoomRatio As Double
+    Public MainZoomRatio As Double = 1
     Dim Font205 As BaseLib205.FontStrct
     Dim Color205 As BaseLib205.ColorStrct
 
