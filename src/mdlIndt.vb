@@ -1877,9 +1877,12 @@ K222:
         Dim end1 As Integer
         Dim LL As Integer
         Dim row As Integer
+        Dim Blnc0 As Integer
 
         With Grid
             BaseCol = Grid205.DG_GetColNm(1)            '日付年カラム
+            ' 1行目を削除する時は、その行の前の残高から残高を計算し直す
+            If nm = 1 Then Blnc0 = Val(CnvInData(BlncNm, .Items(0).Item(BaseCol + 8), ToEdit)) - Val(CnvInData(InMoneyNm, .Items(0).Item(BaseCol + 6), ToEdit)) + Val(CnvInData(OutMoneyNm, .Items(0).Item(BaseCol + 7), ToEdit))
             end1 = dtQ - 1
             If Math.Abs(DataPosF) = 2 Then
                 end1 = end1 + 1
@@ -1904,7 +1907,7 @@ K222:
                 dtQ -= 1
                 NowDtQ = dtQ
                 row = Grid205.DG_GetRowNm(nm)
-                Call SetBlnc(Grid, row)
+                If nm = 1 Then Call SetFirstBlnc(Grid, Blnc0) Else Call SetBlnc(Grid, row)
             End If
 
         End With
