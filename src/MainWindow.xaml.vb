@@ -3300,7 +3300,7 @@ Partial Public Class MainWindow
                     ' fails, the cursor goes one row down.
                     If Rtn >= 0 Then
                         .ScrollIntoView(.Items(Rtn))
-                        Rtn = 0
+                        row = Rtn : Rtn = 0
                     Else
                         Beep()
                         row += 1
@@ -3319,7 +3319,7 @@ Partial Public Class MainWindow
                     Rtn = ReReadIoData(1, 0, 0)
                     If Rtn >= 0 Then
                         .ScrollIntoView(.Items(Rtn))
-                        Rtn = 0
+                        row = Rtn : Rtn = 0
                     Else
                         ' If later data cannot be loaded, the cursor returns to the last data
                         ' row.

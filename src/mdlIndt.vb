@@ -499,6 +499,7 @@ Module mdlIndt
             CheckInData = -1
         ElseIf CC = 7 Then
             CheckInData = 3
+            InDtChngF = True
         ElseIf CC = 5 Then
             ElvaraReadOverErr()
             ' After the row-limit message, the date columns (cx 1 to 3) are still accepted; other
@@ -532,9 +533,10 @@ Module mdlIndt
     End Function
 
     Private Function Check1(ByRef Grid As DataGrid, ByRef dt As String, ByVal col As Integer, ByVal row As Integer, ByRef ReReadF As Short) As Short
-        ' BW keeps the year cell's earlier content between calls. A month entry that causes a
-        ' reload puts it back in the row before the other block is read.
+        ' BW keeps the year cell's earlier content of row BWRow between calls. A month entry on
+        ' that row that causes a reload puts it back in the row before the other block is read.
         Static BW As String
+        Static BWRow As Integer = -1
         Dim DateS As String
         Dim iDd, iDd1, iDd2 As Integer
         Dim YY, MM, yyW As Short
@@ -575,7 +577,7 @@ Module mdlIndt
                 ' PreSortF is only ever set here, never cleared, so one out-of-order date keeps it
                 ' True.
                 If Check1 = ToGrid And frmMain.PreSortF = False Then frmMain.PreSortF = CheckDateSort(Grid, dt, row, col)
-                BW = Grid.Items.Item(row).Item(col)
+                BW = Grid.Items.Item(row).Item(col) : BWRow = row
             Case MonthNm
                 If Val(dt) < 1 Or Val(dt) > 12 Then
                     Check1 = 2
@@ -621,7 +623,7 @@ Module mdlIndt
                                     If KK Then ReReadF = -1      'BtnCancel
                                 End If
                                 If ReReadF = 0 Then
-                                    Grid.Items.Item(row).Item(col - 1) = BW
+                                    If BWRow = row Then Grid.Items.Item(row).Item(col - 1) = BW
                                     KK = frmMain.ReReadIoData(0, Val(AW) + 2000, Val(dt))
                                     If KK < 0 Then
                                         ReReadF = -1
@@ -719,6 +721,7 @@ Module mdlIndt
                     End If
                 Loop Until True
                 If ColChngF Then
+                    InDtChngF = True
                 End If
             Case BlncNm                                         '残高欄入力の処理
                 BlncW = CnvMoney(Grid.Items.Item(row).Item(col), FromMoney)
@@ -1116,14 +1119,14 @@ Module mdlIndt
     '*******************************************************************************/
     '機能:読込みブロックの各月と、その後の新しい月のデータを年別ファイルに書き込み、
     '     年月情報(IoInf, DataQ, AllDataQ, 開始・最終年月日, YearQ)と情報ファイルを更新
-    '     書込んだ月はすべて読込みブロックに入れる
+    '     読込みブロック外の月は、ファイルのデータに加えて書く。ブロックが最終月までの時は、その後の新しい月をブロックに加える
     '引数：情報, データ数, データ
     '戻値: 0/正常　-1/異常(メッセージ表示済み)
     '*******************************************************************************/
     Public Function ElvaraWrite(ByRef ElvaraInf As ElvaraInfStrct, ByVal DataQ As Short, ByVal ELVARA() As ElvaraStrct) As Short
         Dim MD(11) As List(Of ElvaraStrct)
         Dim RecSum(11) As Short
-        Dim BS, BE, SS As Integer
+        Dim BS, BE, SS, LS, LE, OldLst As Integer
         Dim yy, mm, YrNm, WriteQ As Short
         Dim II, StartRec As Integer
         Dim flnm As Integer = 0
@@ -1133,6 +1136,8 @@ Module mdlIndt
             ' 書き込む月の範囲(月通し番号＝年*12+月-1)：読込みブロックとデータの月
             BS = Integer.MaxValue : BE = -1
             If .NowYear > 0 Then BS = .NowYear * 12 + .NowMonth - 1 : BE = BS + .NowMonthQ - 1
+            LS = BS : LE = BE
+            OldLst = .LstYear * 12 + .LstMonth - 1
             For II = 0 To DataQ - 1
                 If ELVARA(II).Month > 0 Then
                     SS = ELVARA(II).year * 12 + ELVARA(II).Month - 1
@@ -1145,11 +1150,11 @@ Module mdlIndt
             Try
                 For yy = BS \ 12 To BE \ 12
                     YrNm = yy - .FstYear
-                    ' 範囲外の月はファイルのデータ、範囲内の月は新しいデータで年ファイルを書き直す
+                    ' 読込みブロック内の月は新しいデータだけ、ブロック外の月はファイルのデータに加えて年ファイルを書き直す
                     For mm = 1 To 12
                         MD(mm - 1) = New List(Of ElvaraStrct)
                         SS = yy * 12 + mm - 1
-                        If SS < BS Or SS > BE Then
+                        If SS < LS Or SS > LE Then
                             If ElvaraMonthRead(ElvaraInf, yy, mm, MD(mm - 1)) < 0 Then Throw New System.IO.IOException()
                         End If
                     Next mm
@@ -1200,7 +1205,9 @@ Module mdlIndt
                 Return -1
             End Try
 
-            .NowYear = BS \ 12 : .NowMonth = BS Mod 12 + 1 : .NowMonthQ = BE - BS + 1
+            If LE < 0 Then LS = BS : LE = BE
+            If LE >= OldLst Then LE = Math.Max(LE, BE)
+            .NowYear = LS \ 12 : .NowMonth = LS Mod 12 + 1 : .NowMonthQ = LE - LS + 1
         End With
         Return 0
     End Function
