@@ -3319,7 +3319,7 @@ Partial Public Class MainWindow
                     Rtn = ReReadIoData(1, 0, 0)
                     If Rtn >= 0 Then
                         .ScrollIntoView(.Items(Rtn))
-                        row = Rtn : Rtn = 0
+                        Rtn = 0
                     Else
                         ' If later data cannot be loaded, the cursor returns to the last data
                         ' row.

@@ -1209,6 +1209,11 @@ Module mdlIndt
             If LE >= OldLst Then LE = Math.Max(LE, BE)
             .NowYear = LS \ 12 : .NowMonth = LS Mod 12 + 1 : .NowMonthQ = LE - LS + 1
         End With
+        ' ブロック外の月に書いた行は、ブロックを読み直してグリッドから外す
+        If (BS < LS Or BE > LE) AndAlso ElvaraRead(ElvaraInf, NowDtQ, mdlMain.ELVARA, 0) = 0 Then
+            MX.DataQ = NowDtQ
+            SetGridData(NowDtQ, mdlMain.ELVARA)
+        End If
         Return 0
     End Function
 
