@@ -1772,7 +1772,8 @@ NoSetting:
     ' Appends dt at the next rank of one table. With flag 0 (item table), nm is the direction 0/1
     ' and the name goes into the slot ItemId names at that rank. With flag 1 (breakdown) or any
     ' other value (shop), nm is the combined item number and the name goes into the nam slot that
-    ' ID names at the new RegQ. There is no capacity check here, so callers must test first, as CheckItemNameAcc does.
+    ' ID names at the new RegQ. There is no capacity check here, so callers must test first, as
+    ' CheckItemNameAcc does.
     ' Returns the write result, or 0 when WriteF is False.
     Dim tblq As Short, RetVal As Short
 
