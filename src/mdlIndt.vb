@@ -1120,6 +1120,7 @@ Module mdlIndt
     '機能:読込みブロックの各月と、その後の新しい月のデータを年別ファイルに書き込み、
     '     年月情報(IoInf, DataQ, AllDataQ, 開始・最終年月日, YearQ)と情報ファイルを更新
     '     読込みブロック外の月は、ファイルのデータに加えて書く。ブロックが最終月までの時は、その後の新しい月をブロックに加える
+    '     その後、ブロックより後のレコードの残高を最終月まで書き直す(ElvaraBlncCarry)
     '引数：情報, データ数, データ
     '戻値: 0/正常　-1/異常(メッセージ表示済み)
     '*******************************************************************************/
@@ -1199,6 +1200,9 @@ Module mdlIndt
                     If ElvaraMonthRead(ElvaraInf, .LstYear, .LstMonth, MD(0)) < 0 Then Throw New System.IO.IOException()
                     .LstDay = MD(0)(MD(0).Count - 1).day
                 End If
+                ' ブロックより後(ブロックより前の月にも書いた時はその月から)の残高を最終月まで書き直す
+                SS = LE + 1 : If BS < LS Then SS = BS
+                If ElvaraBlncCarry(ElvaraInf, SS) < 0 Then Throw New System.IO.IOException()
             Catch ex As System.Exception
                 If flnm <> 0 Then FileClose(flnm)
                 frmMsg.MsgOK("入出金ﾃﾞｰﾀの書込みに失敗しました。", "入出金データの書込み", Nothing, 0, 0)
@@ -1214,6 +1218,62 @@ Module mdlIndt
             MX.DataQ = NowDtQ
             SetGridData(NowDtQ, mdlMain.ELVARA)
         End If
+        Return 0
+    End Function
+
+    '*******************************************************************************/
+    '機能:月通し番号 SN(年*12+月-1)の月から最終月まで、年ファイルの順に各レコードの残高を
+    '     前のレコードの残高＋入金－出金に書き直す(前にレコードの無い最初のレコードはその残高のまま)
+    '戻値: 0/正常　-1/異常
+    '*******************************************************************************/
+    Private Function ElvaraBlncCarry(ByRef ElvaraInf As ElvaraInfStrct, ByVal SN As Integer) As Short
+        Dim MD As New List(Of ElvaraStrct)
+        Dim RecSum(11) As Short
+        Dim yy, mm, YrNm As Short
+        Dim II, StartRec, Blnc As Integer
+        Dim BlncF As Boolean = False
+        Dim flnm As Integer = 0
+        Dim W As New ElvaraStrct
+
+        With ElvaraInf
+            ' 前の残高：SN より前でデータのある最後の月の最終レコード
+            yy = (SN - 1) \ 12 : mm = (SN - 1) Mod 12 + 1
+            Do While CmpYrMt(yy, mm, .FstYear, .FstMonth) >= 0
+                If .IoInf(yy - .FstYear, mm - 1).DataQ > 0 Then
+                    If ElvaraMonthRead(ElvaraInf, yy, mm, MD) < 0 Then Return -1
+                    Blnc = MD(MD.Count - 1).Blnc : BlncF = True
+                    Exit Do
+                End If
+                AddSubMonth(yy, mm, -1)
+            Loop
+            Try
+                For yy = SN \ 12 To .LstYear
+                    YrNm = yy - .FstYear
+                    If .DataQ(YrNm) = 0 Then Continue For
+                    For mm = 0 To 11
+                        RecSum(mm) = .IoInf(YrNm, mm).MaxRec
+                        If mm > 0 Then RecSum(mm) += RecSum(mm - 1)
+                    Next mm
+                    flnm = FreeFile()
+                    ElvaraBinaryOpen(GetIoFileName(yy, ElvaraInf), flnm)
+                    For mm = 1 To 12
+                        If yy * 12 + mm - 1 < SN Then Continue For
+                        StartRec = GetStartRecNm(mm, RecSum)
+                        For II = StartRec To StartRec + .IoInf(YrNm, mm - 1).DataQ - 1
+                            ElvaraBinaryRead(flnm, II, W)
+                            If BlncF Then Blnc += W.InMoney - W.OutMoney Else Blnc = W.Blnc : BlncF = True
+                            W.Blnc = Blnc
+                            ElvaraBinaryWrite(flnm, II, W)
+                        Next II
+                    Next mm
+                    FileClose(flnm)
+                    flnm = 0
+                Next yy
+            Catch ex As System.Exception
+                If flnm <> 0 Then FileClose(flnm)
+                Return -1
+            End Try
+        End With
         Return 0
     End Function
 

@@ -138,4 +138,42 @@ Public Class ElvaraFileTests
         Assert.Equal(New Short() {2026, 1}, New Short() {inf.LstYear, inf.LstMonth})
     End Sub
 
+    <Fact>
+    Public Sub BlncCarry_RecalculatesEveryLaterRecordAcrossYearFiles()
+        ' 2025/01/01 初期残高 100,000、毎月 5,000 の出金。2 月を 6,000 にして 7 月まで書いた後の状態で、
+        ' 8 月からの残高は古いまま (12 月 40,000、2026 年 1 月 35,000)。月ごとに 2 レコードの枠。
+        Dim inf As ElvaraInfStrct = NewInf()
+        inf.FstYear = 2025 : inf.FstMonth = 1 : inf.LstYear = 2026 : inf.LstMonth = 1
+        inf.DataQ(0) = 13 : inf.DataQ(1) = 1
+        Dim y2025 As New List(Of Byte)
+        y2025.AddRange(RecBytes(2025, 1, 1, "初期残高", 0, 100000))
+        y2025.AddRange(RecBytes(2025, 1, 25, "食費", 5000, 95000))
+        inf.IoInf(0, 0).MaxRec = 2 : inf.IoInf(0, 0).DataQ = 2
+        For m As Short = 2 To 12
+            Dim outM As Integer = If(m = 2, 6000, 5000)
+            Dim blnc As Integer = If(m <= 7, 94000 - 5000 * (m - 1), 100000 - 5000 * m)
+            y2025.AddRange(RecBytes(2025, m, 25, "食費", outM, blnc))
+            y2025.AddRange(New Byte(107) {})
+            inf.IoInf(0, m - 1).MaxRec = 2 : inf.IoInf(0, m - 1).DataQ = 1
+        Next
+        Dim f2025 As String = IO.Path.Combine(Dir, "Io2025.usr")
+        Dim f2026 As String = IO.Path.Combine(Dir, "Io2026.usr")
+        IO.File.WriteAllBytes(f2025, y2025.ToArray())
+        IO.File.WriteAllBytes(f2026, RecBytes(2026, 1, 25, "食費", 5000, 35000))
+        inf.IoInf(1, 0).MaxRec = 2 : inf.IoInf(1, 0).DataQ = 1
+        Dim BlncOf = Function(f As String, rec As Integer) BitConverter.ToInt32(IO.File.ReadAllBytes(f), (rec - 1) * 108 + 104)
+
+        Dim args() As Object = {inf, 2025 * 12 + 7}                    '8 月から
+        Assert.Equal(0, CInt(Indt("ElvaraBlncCarry", args)))
+        Assert.Equal(64000, BlncOf(f2025, 13))                           '7 月は書き直さない
+        Assert.Equal(59000, BlncOf(f2025, 15))
+        Assert.Equal(39000, BlncOf(f2025, 23))
+        Assert.Equal(34000, BlncOf(f2026, 1))
+        Assert.Equal("食費", Sjis.GetString(IO.File.ReadAllBytes(f2025), 22 * 108 + 6, 4))
+
+        ' 前にレコードの無い開始月からは、初期残高をそのまま使って数え直す
+        Assert.Equal(0, CInt(Indt("ElvaraBlncCarry", inf, 2025 * 12)))
+        Assert.Equal(New Integer() {100000, 95000, 89000, 34000}, New Integer() {BlncOf(f2025, 1), BlncOf(f2025, 2), BlncOf(f2025, 3), BlncOf(f2026, 1)})
+    End Sub
+
 End Class
