@@ -3062,6 +3062,7 @@ Partial Public Class MainWindow
                             rtNum = frmMsg.MsgYesNo(msg, TblNam, Nothing, 0, 0, 0)
                             If rtNum = 0 Then
                                 Mbox.Items.Add(RTrim(dt))
+                                If TblNo = 0 Then lstITEM(TblNm).Items.Add(RTrim(dt))
                                 rtNum = TblAdd(TblNo, TblNm, dt, False)
                                 TableChangeF(TblNo) = 1
                                 Beep()

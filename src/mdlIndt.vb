@@ -684,6 +684,7 @@ Module mdlIndt
                     If Val(CalcW) < 0 Or Val(CalcW) > Val(New String("9"c, 9)) Then
                         Check1 = 4
                     ElseIf Val(CalcW) = 0 Then
+                        dt = CalcW
                         ' A zero amount on the first empty row after the data is ignored, so no
                         ' record is added.
                         If cy = NowDtQ + 1 Then

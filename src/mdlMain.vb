@@ -1871,6 +1871,7 @@ NoSetting:
       i = GetItemRegNm(ItemIo, ItemNo)                '項目名のシーケンシャル番号を取得
       Call GetNewBrkDn(BrkDnDt(i - 1))                'ブレークダウン テーブルデータ
       Call GetNewShop(ShopDt(i - 1))                  'ショップ    テーブルデータ
+      TableChangeF(1) = 1 : TableChangeF(2) = 1       '消した内訳・店名もファイルに書く
 
       '--------削除時点で空白を圧縮するように 09/19/2011
       'レコードの移管
