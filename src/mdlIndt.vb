@@ -1764,6 +1764,7 @@ K222:
         Dim MsgS, MsgNm As String
         Dim NowRec As Short
         Dim HHW() As ElvaraStrct
+        Dim Blnc0 As Integer
 
         If dtQ < 2 Then Exit Sub
         frmMain.Cursor = System.Windows.Input.Cursors.Wait
@@ -1781,6 +1782,8 @@ K222:
         End If
 
         dtQ = LL
+        ' The balance before data row 1, taken before sorting as DelGridLine does it.
+        Blnc0 = ELVARA(0).Blnc - ELVARA(0).InMoney + ELVARA(0).OutMoney
         ReDim HHW(dtQ - 1)
         ' Starting value that is larger than any yyyymmdd date with a year below 3000.
         b1 = 30000000
@@ -1821,9 +1824,9 @@ K222:
         Loop While KK <= dtQ
         With c
             Call SetGridData(dtQ, HHW, False)
-            ' Balances are recalculated from data row 2 down, using the balance of the first row
-            ' after sorting.
-            Call SetBlnc(c, Grid205.DG_GetRowNm(2))
+            ' Balances are recounted from the balance before data row 1, so whichever row the sort
+            ' brings to the top shows that balance plus its own amount.
+            Call SetFirstBlnc(c, Blnc0)
         End With
 
         frmMsg.MsgOff()
