@@ -168,6 +168,13 @@ Partial Public Class MainWindow
                 Exit Sub
             End If
         End If
+        ' The entries are committed and written as the exit menu does. An edit that is refused
+        ' keeps the window open.
+        If InDataRegEnd(2) <> 0 Then
+            e.Cancel = True
+            Exit Sub
+        End If
+        InDataEnd(ElvaraInf)
         CloseHhelp()
         ' AllEndPrcs ends the process, so nothing after it runs.
         AllEndPrcs()
@@ -1295,7 +1302,7 @@ Partial Public Class MainWindow
                             .Text = ""
                     End Select
                 End With
-                .stsDate.Items.Add(.TssDate(i))
+                If newTb = True Then .stsDate.Items.Add(.TssDate(i))
             Next
             Mtxt = "[登録データ]は登録済全データの開始～最終日付、[表示データ]は現在読込済データの開始～最終日付"
             SetToolTip(.stsDate, Mtxt)
@@ -1320,7 +1327,7 @@ Partial Public Class MainWindow
         AccLink.TempQ += 1
         ' TempQ counts entries and is stored in column 11 as the 1-based link. The first entry
         ' writes "1" and uses array index 0.
-        dGrid.Items(row).col(Grid205.DG_GetColNm(11)) = Format(AccLink.TempQ, "")
+        dGrid.Items(row).item(Grid205.DG_GetColNm(11)) = Format(AccLink.TempQ, "")
         ' The three arrays grow together, so each stays TempQ long.
         ReDim Preserve AccLink.TempFlag(AccLink.TempQ - 1)
         ReDim Preserve AccLink.TempDataOld(AccLink.TempQ - 1)
@@ -2014,13 +2021,14 @@ Partial Public Class MainWindow
         With nCell
             scrPt = Grid.PointToScreen(New Point(0, 0))
             nTop = CInt(.Top + .Height - 4)
-            mvScrn = frmMain.Top + frmMain.Height - (nTop + nY + scrPt.Y)
+            ' The cell top is in unscaled grid units, so it is zoomed like the calendar height.
+            mvScrn = frmMain.Top + frmMain.Height - (nTop * MainZoomRatio + nY + scrPt.Y)
             ' The status bar covers the bottom of the window, so its height is taken off the
             ' free space.
             mvScrn = mvScrn - stsDate.ActualHeight
             If mvScrn < 0 Then
                 ' 画面下にはみ出す場合はスクロールする
-                lnHt = .Height
+                lnHt = .Height * MainZoomRatio
                 moveRow = CInt(Math.Abs(mvScrn) / lnHt)
                 If moveRow > 0 Then
                     Return ScrollForBoard(Grid, nRow, nCol, moveRow, "カレンダー")
