@@ -170,6 +170,8 @@ Public Class DinWindow
         ' The separator at position 5 is kept so the result goes back in the caller's format.
         Dim CrtFMD As String = Mid(SelDate, 5, 1)
 
+        ' The fixed texts of SetDinSelDate are set first, so the caller's texts replace them.
+        SetDinSelDate()
         lblMsg.Text = msg
         Me.Title = ttl
         cmdOk.Content = cmd1
@@ -188,12 +190,13 @@ Public Class DinWindow
             .SelectedDate = tDate
             NonClndrF = False
         End With
-        SetDinSelDate()
 
 
         ' It defaults to cancel, so closing the window any other way than with the OK button or a
-        ' date click returns -1.
+        ' date click returns -1. A date changed by keyboard in an earlier showing no longer
+        ' counts as a pick.
         CancelF = True
+        DateChangeF = False
         ' X and Y both 0 centre the window. A positive X uses X and Y. A negative X reuses the
         ' position from the last showing.
         If X = 0 And Y = 0 Then

@@ -131,8 +131,9 @@ Partial Public Class MsgWindow
     ''' Call only after MsgOn. With no loading window, MsgInst is Nothing and Close throws.
     ''' </summary>
     Public Sub MsgOff()
-        ' Close on the loading window runs that window's own Closing handler. Its MsgInst is
-        ' Nothing, so it is hidden, not closed.
+        ' The loading window's Closing handler, which would only hide it, is taken off first, so
+        ' the window is closed and released.
+        RemoveHandler MsgInst.Closing, AddressOf MsgInst.MsgWindow_Closing
         MsgInst.Close()
         MsgInst = Nothing
 
@@ -162,13 +163,13 @@ Partial Public Class MsgWindow
                 .MaxWidth = 600.0
             End With
             Dim SpWd, SaveWd As Double
-            ' The second out value is the height despite the name. Example: a width of 800 is
-            ' capped to 600, and a height of 200 becomes 240 to make room for the extra wrapped
-            ' lines.
+            ' The second out value is the height despite the name. A width over 600 is capped, and
+            ' the text's own height is multiplied by the lines it wraps onto, one for each 540 of
+            ' its width (600 less the margins). Example: a width of 1200 wraps onto 3 lines.
             GetWindowSize(.txtMsg, SaveWd, SpWd, 2)  '下段にボタンがあるから２を渡してる
             If SaveWd > 600.0 Then
+                SpWd += (SpWd - WinTitleHeight - WinFrameWidth - 70.0) * (Math.Ceiling((SaveWd - 40.0) / 540.0) - 1.0)
                 SaveWd = 600.0
-                SpWd *= 1.2
             End If
             .Width = SaveWd
             '２．その時のコントロールの大きさで戻して貰う
@@ -199,7 +200,7 @@ Partial Public Class MsgWindow
                 ' grows by the shortfall and the buttons start at the left edge.
                 SpcX = (.Width - WinFrameWidth - .Button1.Width - .Button2.Width - BtnMgn) / 2
                 If SpcX < 0.0 Then
-                    Me.Width -= SpcX
+                    Me.Width -= SpcX * 2.0
                     SpcX = 0.0
                 End If
                 Canvas.SetLeft(.Button1, SpcX)
@@ -288,8 +289,9 @@ Partial Public Class MsgWindow
 
     Private Sub MsgWindow_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
 
-        ' Closing is always cancelled. A window that owns a loading window takes it down through
-        ' MsgOff; any other window is hidden with SelNm -1.
+        ' Closing is cancelled, except for a loading window, whose handler MsgOff takes off. A
+        ' window that owns a loading window takes it down through MsgOff; any other window is
+        ' hidden with SelNm -1.
         e.Cancel = True
         If Not IsNothing(MsgInst) Then
             MsgOff()

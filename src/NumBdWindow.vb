@@ -41,11 +41,16 @@ Partial Public Class NumBdWindow
 
     ''' <summary>
     ''' Closing is cancelled and the window only hidden, so the same instance can be shown again.
-    ''' CancelF makes a close from outside count as Escape.
+    ''' CancelF makes a close from outside count as Escape. A modeless board that is showing ends
+    ''' through the ESC key, so its text is put back and its owner is told.
     ''' </summary>
     Private Sub NumBdWindow_Closing(sender As Object, e As CancelEventArgs) _
     Handles Me.Closing
         e.Cancel = True
+        If Not ModalFlag And IsVisible Then
+            Btn_Click(btn(EscNm), Nothing)
+            Exit Sub
+        End If
         CancelF = True
         Me.Hide()
     End Sub
@@ -86,6 +91,9 @@ Partial Public Class NumBdWindow
             NumBdInput = -2
         End Try
         dnumED = Nothing
+        ' A new board takes this one's place, so its Closing handler, which would only hide it, is
+        ' taken off and the window is closed and released.
+        RemoveHandler Me.Closing, AddressOf NumBdWindow_Closing
         Me.Close()
         frmNumBd = New NumBdWindow()
         '２回以上使用した場合の、多重表示による不具合の防止策
@@ -155,10 +163,10 @@ Partial Public Class NumBdWindow
                          Optional ByVal Msg As String = Nothing)
         Try
             With Me
-                ' The board is built only on the first call or for the prompt form. Later calls
-                ' keep the text box bound first and ignore the ED passed in.
-                If (Flag = 1) Or IsNothing(NumED) Then
-                    NumED = ED
+                ' Every call binds the text box passed in. The board is built only on the first
+                ' call or for the prompt form.
+                NumED = ED
+                If (Flag = 1) Or IsNothing(btn(0)) Then
                     Me.NumBoardInit(Flag, Msg)
                 End If
                 If l >= 0 Then .Left = l

@@ -76,8 +76,8 @@ Namespace My
             <Global.System.Diagnostics.DebuggerHidden()> _
             Private Shared Function Create__Instance__(Of T As {New, Global.System.Windows.Window})(ByVal instance As T) As T
                 ' An existing instance is returned unchanged. Otherwise the type is recorded
-                ' before construction, so a constructor that reaches My.Windows for its own type
-                ' throws instead of recursing.
+                ' during construction, so a constructor that reaches My.Windows for its own type
+                ' throws instead of recursing, and taken off again once the window is built.
                 If instance Is Nothing Then
                     If s_WindowBeingCreated IsNot Nothing Then
                         If s_WindowBeingCreated.ContainsKey(GetType(T)) = True Then
@@ -89,7 +89,11 @@ Namespace My
                         s_WindowBeingCreated = New Global.System.Collections.Hashtable
                     End If
                     s_WindowBeingCreated.Add(GetType(T), Nothing)
-                    Return New T()
+                    Try
+                        Return New T()
+                    Finally
+                        s_WindowBeingCreated.Remove(GetType(T))
+                    End Try
                 Else
                     Return instance
                 End If
