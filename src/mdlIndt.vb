@@ -1336,6 +1336,8 @@ Module mdlIndt
             For BB = MinYear To MaxYear
                 AA = ElvaraInfRead(ElvaraInf, (BB - .FstYear) + 1)
                 If AA = 0 Then Call ElvaraInfSub(BB, WriteQ, ElvaraInf)
+                ' A year file that cannot be read fails the whole read; a missing one is skipped.
+                If AA < 0 Then Zeni = AA
             Next BB
 K222:
 

@@ -214,7 +214,7 @@ Module mdlIni
     Public Function InitRgst(ByVal InitFile As String, ByRef IT As InitStrct) As Short
         Dim dt() As String = Nothing
         '
-        Dim IniForm As frmIni = New frmIni
+        Dim IniForm As frmIni = mdlMain.frmIni
         '
         Dim RetCod As Short
         ''
@@ -332,7 +332,7 @@ Module mdlIni
     ''' into a control here, and GetIniData leaves their dt entry untouched.
     ''' </summary>
     Private Sub SetIniData(ByRef dtQ As Short, ByRef dt() As String)
-        Dim IniForm As frmIni = New frmIni
+        Dim IniForm As frmIni = mdlMain.frmIni
         Dim II As Short
         Dim IniCbo As ComboBox
         Dim IniTxt As TextBox
@@ -370,7 +370,7 @@ Module mdlIni
     End Sub
 
     Private Sub GetIniData(ByRef dtQ As Short, ByRef dt() As String)
-        Dim IniForm As frmIni = New frmIni
+        Dim IniForm As frmIni = mdlMain.frmIni
         Dim II As Short
         '
         For II = 0 To dtQ - 1
@@ -443,7 +443,7 @@ Module mdlIni
         Dim WK As String
         Dim RetCod As Short
         '
-        Dim IniFrm As frmIni = New frmIni
+        Dim IniFrm As frmIni = mdlMain.frmIni
         '
         Dim wk1 As TextBox
         Dim wk2 As TextBox
@@ -1691,7 +1691,7 @@ Module mdlIni
     End Sub
 
     Public Sub ChangeIniTabPage(ByVal flag As Short)
-        Dim IniFm As frmIni = New frmIni
+        Dim IniFm As frmIni = mdlMain.frmIni
         Dim TB As TabControl
         '
         TB = IniFm.tabIni

@@ -135,8 +135,7 @@ Module mdlSub
         Dim FilterF As Boolean
 
         ' Dir and FileLen below take bare names, so the search runs with the current directory
-        ' switched to Fldr. It is restored before a normal return and when the switch itself
-        ' fails.
+        ' switched to Fldr. It is restored before every return.
         CurrentDrv = My.Computer.FileSystem.CurrentDirectory   '現在のフォルダを記録
         Try
             My.Computer.FileSystem.CurrentDirectory = Fldr
@@ -172,6 +171,7 @@ Module mdlSub
             GetFileList = FileSryFiles              ' ファイル数を関数値として返す
         Catch ex As Exception
             ' Any error gives -1, which callers treat like no files.
+            My.Computer.FileSystem.CurrentDirectory = CurrentDrv   'フォルダを戻す
             GetFileList = -1
         End Try
     End Function
