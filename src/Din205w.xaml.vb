@@ -55,7 +55,7 @@ Public Class DinWindow
         Me.Hide()
     End Sub
 
-    Private Sub frmDIN_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Private Sub DinWindow_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
     End Sub
 
     Private Sub DinWindow_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
@@ -81,10 +81,10 @@ Public Class DinWindow
         Dim vfh As Integer = BsBtnHeight
         Icon = MainIcon
         SetCtrlFont()
-        Dim X, Y As Integer
-        Dim tHeight As Integer
+        Dim sHeight, tHeight As Integer
+        Dim tWidth As Integer
         Dim fStyle As System.Windows.FontStyle
-        BaseLib205.GetStringSize(Me, "漢", Me.FontFamily, Me.FontSize, Y, tHeight, fStyle)
+        BaseLib205.GetStringSize(Me, "漢", Me.FontFamily, Me.FontSize, tHeight, tWidth, fStyle)
         Dim ObjHd As Short ''' 項目見出しフォントサイズ
         Dim ObjRw As Short ''' 項目入力枠フォント
         ObjHd = 10
@@ -92,10 +92,10 @@ Public Class DinWindow
         Dim FontSbb As New BaseLib205.FontWPF(ttF.FontFamily.Source, ttF.Size, ttF.Style, ttF.Weight)
         Dim ttFs As FontWPF = Font205.FontS
         Dim FontS As New BaseLib205.FontWPF(ttFs.FontFamily.Source, ttFs.Size, ttFs.Style, ttFs.Weight)
-        Dim sHeight As Integer
-        BaseLib205.GetStringSize(Me, "漢漢漢", FontS.FontFamily, FontS.Size, X, sHeight, fStyle)
+        Dim sWidth As Integer
+        BaseLib205.GetStringSize(Me, "漢漢漢", FontS.FontFamily, FontS.Size, sHeight, sWidth, fStyle)
         Dim vfLine As Integer
-        vfLine = sHeight
+        vfLine = sWidth
 
 
         With cldDin
@@ -159,7 +159,7 @@ Public Class DinWindow
                             ByRef msg As String, ByRef ttl As String, ByRef X As Short, ByRef Y As Short) As Short
     End Function
 
-    Dim ah As Short, ai As Short '' 前回位置保存
+    Dim KpLeft As Short, KpTop As Short '' 前回位置保存
 
     Public Function DataSelXDate(ByRef SelDate As String, ByRef msg As String, ByRef ttl As String, ByRef cmd1 As String, ByRef cmd2 As String, ByRef X As Integer, ByRef Y As Integer) As Short
         Dim sprc As Short
@@ -206,8 +206,8 @@ Public Class DinWindow
                 Left = X
                 Top = Y
             Else
-                Left = ah
-                Top = ai
+                Left = KpLeft
+                Top = KpTop
             End If
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -217,8 +217,8 @@ Public Class DinWindow
             Me.ShowDialog()
             ' Saved after every showing so a later call with a negative X can reopen in the same
             ' place.
-            ah = Left
-            ai = Top
+            KpLeft = Left
+            KpTop = Top
             If CancelF = True Then
                 ret = -1
                 Exit Do

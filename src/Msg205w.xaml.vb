@@ -69,14 +69,12 @@ Partial Public Class MsgWindow
     Public Sub MsgOK(ByRef msg As String, ByRef ttl As String, _
     Optional ByVal Frm As System.Windows.Forms.Form = Nothing, Optional ByVal x As Short = 0, Optional ByVal y As Short = 0)
 
-        Dim ret As Short
         Dim SelQ As Short = 1    '選択数（これは返却数と異なる）OKとNOはOK/Cancelへ
         Dim Sel(0) As String
         Sel(0) = "ＯＫ"
         ' The result is discarded, so pressing OK and closing the window look the same to the
         ' caller.
-        ret = Msg205(SelQ, Sel, msg, ttl)
-        Exit Sub
+        Msg205(SelQ, Sel, msg, ttl)
 
     End Sub
 
@@ -162,18 +160,18 @@ Partial Public Class MsgWindow
                 .Text = msg
                 .MaxWidth = 600.0
             End With
-            Dim SpWd, SaveWd As Double
-            ' The second out value is the height despite the name. A width over 600 is capped, and
+            Dim SaveHt, SaveWd As Double
+            ' The second out value is the height. A width over 600 is capped, and
             ' the text's own height is multiplied by the lines it wraps onto, one for each 540 of
             ' its width (600 less the margins). Example: a width of 1200 wraps onto 3 lines.
-            GetWindowSize(.txtMsg, SaveWd, SpWd, 2)  '下段にボタンがあるから２を渡してる
+            GetWindowSize(.txtMsg, SaveWd, SaveHt, 2)  '下段にボタンがあるから２を渡してる
             If SaveWd > 600.0 Then
-                SpWd += (SpWd - WinTitleHeight - WinFrameWidth - 70.0) * (Math.Ceiling((SaveWd - 40.0) / 540.0) - 1.0)
+                SaveHt += (SaveHt - WinTitleHeight - WinFrameWidth - 70.0) * (Math.Ceiling((SaveWd - 40.0) / 540.0) - 1.0)
                 SaveWd = 600.0
             End If
             .Width = SaveWd
             '２．その時のコントロールの大きさで戻して貰う
-            .Height = SpWd
+            .Height = SaveHt
             '３．コントロールの高さと幅に基づいてウィンドウの大きさを設定
 
             .Button1.Content = Sel(0)

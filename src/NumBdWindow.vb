@@ -171,13 +171,13 @@ Partial Public Class NumBdWindow
                 End If
                 If l >= 0 Then .Left = l
                 If t >= 0 Then .Top = t
-                Dim x, y As Integer
+                Dim Wd, Ht As Integer
                 ' A negative width or height means the size from the previous use. SetFormSize
                 ' replaces 0 or any other out-of-range value with the default.
-                If w >= 0 Then x = w Else x = NumFormWidth
-                If h >= 0 Then y = h Else y = NumFormHeight
+                If w >= 0 Then Wd = w Else Wd = NumFormWidth
+                If h >= 0 Then Ht = h Else Ht = NumFormHeight
                 NowString = RTrim(NumED.Text)
-                SetFormSize(x, y)
+                SetFormSize(Wd, Ht)
             End With 'Me
         Catch ex As Exception
         End Try
@@ -225,7 +225,7 @@ Partial Public Class NumBdWindow
                     .Height = 20
                     Grid.SetRow(cBox, 0)
                     Grid.SetColumn(cBox, 0)
-                    Grid.SetColumnSpan(cBox, 4)
+                    Grid.SetColumnSpan(cBox, BtnCols)
                     Call BL.SetFontWPF(cBox, New BL.FontWPF("メイリオ", 8, Nothing, Nothing))
                     .Background = BL.GetBrushFromOle(16777184)
                     .Foreground = BL.GetBrushFromOle(2254438)
@@ -238,7 +238,7 @@ Partial Public Class NumBdWindow
                     .Height = 30
                     Grid.SetRow(NumED, 1)
                     Grid.SetColumn(NumED, 0)
-                    Grid.SetColumnSpan(NumED, 4)
+                    Grid.SetColumnSpan(NumED, BtnCols)
                     Call BL.SetFontWPF(NumED, New BL.FontWPF("メイリオ", 18, Nothing, Nothing))
                     .Background = BL.GetBrushFromOle(16777215)
                     .Foreground = BL.GetBrushFromOle(2245734)
@@ -249,7 +249,7 @@ Partial Public Class NumBdWindow
             Else
             End If
 
-            For n As Short = 0 To 14
+            For n As Short = 0 To BtnQ - 1
                 btn(n) = New Button()
                 MainGrid.Children.Add(btn(n))
                 ' Buttons start at row 2. For example, n=14 gives row 5 and column 2, and it spans

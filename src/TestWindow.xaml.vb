@@ -47,7 +47,7 @@ Public Class TestWindow
         ' Clearing first keeps a repeat call from adding duplicate column names, which DataTable
         ' rejects.
         m_table.Columns.Clear()
-        For nCol As Integer = 0 To 8
+        For nCol As Integer = 0 To colQ - 1
             m_table.Columns.Add(BindItem(nCol), GetType(String))
         Next
         ' All MaxDataQ rows are created, e.g. 100, with only the first MainDataQ (5) holding text
@@ -96,8 +96,8 @@ Public Class TestWindow
 
         ' Names item0 to item8 must match the column names GetMainData creates, since each grid
         ' column binds by name.
-        ReDim BindItem(8)
-        For i = 0 To 8
+        ReDim BindItem(MainItemQ - 1)
+        For i = 0 To MainItemQ - 1
             BindItem(i) = "item" + i.ToString
         Next
         Dim gsbr As New SolidColorBrush     ' Grid上の文字色
@@ -111,13 +111,13 @@ Public Class TestWindow
         End With
         Dim rect As System.Drawing.Rectangle = System.Windows.Forms.Screen.PrimaryScreen.Bounds
         nWidth = rect.Width
-        rect = CType(System.Windows.Forms.Screen.PrimaryScreen.Bounds, System.Drawing.Rectangle)
+        rect = System.Windows.Forms.Screen.PrimaryScreen.Bounds
         nHeight = rect.Height
         System.Windows.Forms.Application.DoEvents()
     End Sub
 
     Private Sub SetDataGrid()
-        For i As Integer = 0 To 8
+        For i As Integer = 0 To MainItemQ - 1
             Dim dc As DataGridTextColumn = New DataGridTextColumn
             With dc
                 .Header = MainItemName(i)
@@ -161,17 +161,16 @@ Public Class TestWindow
 
             .SelectionMode = DataGridSelectionMode.Single
             .SelectionUnit = DataGridSelectionUnit.Cell
-            Dim CurCell As New System.Windows.Controls.DataGridCellInfo(2, .Columns(0))
-            .CurrentCell = CurCell
+            .CurrentCell = New System.Windows.Controls.DataGridCellInfo(2, .Columns(0))
             Dim col As DataGridTextColumn = .Columns(2)
         End With
     End Sub
 
-    Private Sub cmdTransForm_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdTransForm.Click
+    Private Sub cmdZoomIn_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdZoomIn.Click
         ZoomInOut(1)
     End Sub
 
-    Private Sub cmdTransForm2_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdTransForm2.Click
+    Private Sub cmdZoomOut_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles cmdZoomOut.Click
         ZoomInOut(-1)
     End Sub
 
@@ -179,10 +178,10 @@ Public Class TestWindow
     Private Sub ZoomInOut(ByVal InOut As Int16)
         Dim OneStep As Double
         '画面を拡大or縮小
-        Select Case CShort(InOut - (-1))
-            Case 2  '拡大
+        Select Case InOut
+            Case 1  '拡大
                 OneStep = 1.05
-            Case 0  '縮小
+            Case -1  '縮小
                 OneStep = 0.95
             Case Else
                 OneStep = 1
