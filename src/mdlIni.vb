@@ -344,7 +344,7 @@ Module mdlIni
                     If (II = MX.FstMonthQNm) Then
                         ' Months 2 to 12 map to list index 0 to 10; for example, 6 months selects
                         ' index 4.
-                        IniCbo.SelectedIndex = Val(dt(II)) - 2
+                        IniCbo.SelectedIndex = Val(dt(II)) - MinFstNowMonthQ
                     ElseIf (II = MX.IoDspSizeNm) Then
                         ' Size -2 to 2 maps to index 0 to 4; the default 0 selects index 2, the
                         ' middle size.
@@ -380,7 +380,7 @@ Module mdlIni
                     ' becomes size 0; the other boxes store their index as it is.
                     dt(II) = Format(IniForm.cboData(II).SelectedIndex)
                     If (II = MX.FstMonthQNm) Then
-                        dt(II) = Format(Val(dt(II)) + 2)
+                        dt(II) = Format(Val(dt(II)) + MinFstNowMonthQ)
                     ElseIf (II = MX.IoDspSizeNm) Then
                         dt(II) = Format((Val(dt(II)) - 2))
                     Else
@@ -489,9 +489,6 @@ Module mdlIni
         Dim DitCnt As Integer
         Dim DatQ As Short
         Dim RetVal As Integer
-        Dim dir As String
-        '
-        dir = InitFile
         '
         dt = Nothing
 
@@ -511,7 +508,7 @@ Module mdlIni
             dt(II - 1) = wk
         Loop
         '
-        RetVal = CsvWrite(FileName, dt, dir, DitCnt, False)
+        RetVal = CsvWrite(FileName, dt, InitFile, DitCnt, False)
         If (RetVal <> DitCnt) Then
             Return -1
         End If
@@ -530,15 +527,12 @@ Module mdlIni
         Dim DiCnt As Integer
         Dim RetVal As Integer
         Dim ItNm As Short
-        Dim dir As String
-        '
-        dir = InitFile
         '
         dt = Nothing
 
         ItNm = 0
         ''
-        RetVal = CsvRead(FileName, dt, dir, 0)
+        RetVal = CsvRead(FileName, dt, InitFile, 0)
         If (RetVal = 0) Then
             Return 1
         End If
@@ -1568,8 +1562,8 @@ Module mdlIni
         itemQ += 1
         ' c1 and c2 feed both the bounds and the caption, so the caption follows any change of
         ' range.
-        c1 = Format(2)
-        c2 = Format(12)
+        c1 = Format(MinFstNowMonthQ)
+        c2 = Format(MaxFstNowMonthQ)
         MX.ItCheck(itemQ, 0) = c1
         MX.ItCheck(itemQ, 1) = c2
         MX.LineName(itemQ) = "家計簿データの１ﾌﾞﾛｯｸあたり読込み月数 (" & c1 & "～" & c2 & ")"
@@ -1578,8 +1572,8 @@ Module mdlIni
         MX.FstMonthQNm = itemQ
         '
         itemQ += 1
-        c1 = Format(100)
-        c2 = Format(1500)
+        c1 = Format(MinMaxOnDataQ)
+        c2 = Format(MaxMaxOnDataQ)
         MX.ItCheck(itemQ, 0) = c1
         MX.ItCheck(itemQ, 1) = c2
         MX.LineName(itemQ) = "１ﾌﾞﾛｯｸあたりの最大入力可能数 (" & c1 & "～" & c2 & ")"

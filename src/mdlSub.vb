@@ -85,7 +85,7 @@ Module mdlSub
             ' The four characters right after the prefix are taken as the year; for Hd "inf"
             ' (LenYM 3) that is characters 4 to 7. The list entries are replaced by these four
             ' characters, so Tdate only ever receives them.
-            nam = CStr(Mid(FileList(n - 1), LenYM + 1, 4))
+            nam = Mid(FileList(n - 1), LenYM + 1, 4)
             MenuTtl(n) = "   " & StrConv(nam, VbStrConv.Wide) & "年の入出金データ   "
             FileList(n - 1) = nam
         Next n
@@ -129,49 +129,47 @@ Module mdlSub
     '*      1.00    : New : (Common)
     '*
     Public Function GetFileList(ByVal Fldr As String, ByVal SrchName As String, ByRef FileName() As String, Optional ByVal Prim As String = "") As Short
-        Dim FileSryFiles As Short
+        Dim FileQ As Short
         Dim LineD As String
-        Dim CurrentDrv As String
+        Dim CurrentFldr As String
         Dim FilterF As Boolean
 
         ' Dir and FileLen below take bare names, so the search runs with the current directory
         ' switched to Fldr. It is restored before every return.
-        CurrentDrv = My.Computer.FileSystem.CurrentDirectory   '現在のフォルダを記録
+        CurrentFldr = My.Computer.FileSystem.CurrentDirectory   '現在のフォルダを記録
         Try
             My.Computer.FileSystem.CurrentDirectory = Fldr
         Catch ex As Exception
-            My.Computer.FileSystem.CurrentDirectory = CurrentDrv   'フォルダを戻す
+            My.Computer.FileSystem.CurrentDirectory = CurrentFldr   'フォルダを戻す
             Return -1
         End Try
         Try
-            FileSryFiles = 0
+            FileQ = 0
             LineD = Dir(SrchName)                       ' 最初のファイル名を取得します。
             Do While LineD <> ""                        ' この記述は、該当するすべてのファイル名を
                 FilterF = False
                 ' Dir's match alone is not trusted. A name is kept only when ClearPrimName of it
                 ' followed by Prim rebuilds it exactly.
                 If Prim <> "" Then
-                    Dim tmp As String
-                    tmp = ClearPrimName(LineD)
-                    If tmp & Prim <> LineD Then FilterF = True
+                    If ClearPrimName(LineD) & Prim <> LineD Then FilterF = True
                 End If
                 If FilterF = False Then
                     ' Empty files are never listed.
                     If FileLen(LineD) > 0 Then
-                        FileSryFiles += 1                      ' ファイル数を１つ増やす
+                        FileQ += 1                      ' ファイル数を１つ増やす
                         ' FileName is only grown, never cleared. With no match it keeps what the
                         ' caller passed and 0 is returned.
-                        ReDim Preserve FileName(FileSryFiles - 1)
-                        FileName(FileSryFiles - 1) = LineD     ' ファイル名を取得し、
+                        ReDim Preserve FileName(FileQ - 1)
+                        FileName(FileQ - 1) = LineD     ' ファイル名を取得し、
                     End If
                 End If
                 LineD = Dir()                           ' 次のファイル名を取得します。
             Loop
-            My.Computer.FileSystem.CurrentDirectory = CurrentDrv   'フォルダを戻す
-            GetFileList = FileSryFiles              ' ファイル数を関数値として返す
+            My.Computer.FileSystem.CurrentDirectory = CurrentFldr   'フォルダを戻す
+            GetFileList = FileQ              ' ファイル数を関数値として返す
         Catch ex As Exception
             ' Any error gives -1, which callers treat like no files.
-            My.Computer.FileSystem.CurrentDirectory = CurrentDrv   'フォルダを戻す
+            My.Computer.FileSystem.CurrentDirectory = CurrentFldr   'フォルダを戻す
             GetFileList = -1
         End Try
     End Function
@@ -243,9 +241,8 @@ Module mdlSub
         Dim Fldr() As String
         Dim CopyF As Boolean
         Dim SDrt As String
-        Dim a2 As String
-        Dim m2 As Short
-        Dim n2 As Short
+        Dim DirNam As String
+        Dim FileQ As Short
 
         ' A bare extension gets its dot, so "usr" becomes ".usr".
         If DstPrim <> "" And Left(DstPrim, 1) <> "." Then
@@ -276,56 +273,56 @@ Module mdlSub
                     ' Dir keeps a single enumeration state, so the whole folder list is gathered
                     ' first; the per-folder Dir calls below restart it. With vbDirectory, Dir also
                     ' returns plain files, hence the attribute test.
-                    a2 = Dir(SDrt & Fnam, vbDirectory)         ' 最初のﾌｫﾙﾀﾞをとりだす。
-                    Do While a2 <> ""               ' この記述は、該当するすべてのﾌｫﾙﾀﾞ名を
-                        If a2 <> "." And a2 <> ".." Then
-                            If (GetAttr(SDrt & a2) And FileAttribute.Directory) =
+                    DirNam = Dir(SDrt & Fnam, vbDirectory)         ' 最初のﾌｫﾙﾀﾞをとりだす。
+                    Do While DirNam <> ""               ' この記述は、該当するすべてのﾌｫﾙﾀﾞ名を
+                        If DirNam <> "." And DirNam <> ".." Then
+                            If (GetAttr(SDrt & DirNam) And FileAttribute.Directory) =
                                                         FileAttribute.Directory Then
                                 SubFld += 1                      ' ファイル数を１つ増やす
                                 ReDim Preserve Fldr(SubFld - 1)
-                                Fldr((SubFld - 1)) = a2 & "\"     ' ファイル名を取得し、
+                                Fldr((SubFld - 1)) = DirNam & "\"     ' ファイル名を取得し、
                             End If
                         End If
-                        a2 = Dir()                           ' 次のﾌｫﾙﾀﾞ名を取得します。
+                        DirNam = Dir()                           ' 次のﾌｫﾙﾀﾞ名を取得します。
                     Loop
                     ' Only one level of subfolders is copied. Folders inside them are not walked.
-                    For m2 = 1 To SubFld
-                        a2 = Dir(SDrt & Fldr(m2 - 1) & Fnam, vbNormal)         ' 最初のファイル名を取得します。
-                        n2 = 0
-                        Do While a2 <> ""               ' この記述は、該当するすべてのファイル名を
-                            n2 += 1                      ' ファイル数を１つ増やす
-                            ' FileAry is reused for each folder. Only the first n2 entries belong
+                    For m = 1 To SubFld
+                        DirNam = Dir(SDrt & Fldr(m - 1) & Fnam, vbNormal)         ' 最初のファイル名を取得します。
+                        FileQ = 0
+                        Do While DirNam <> ""               ' この記述は、該当するすべてのファイル名を
+                            FileQ += 1                      ' ファイル数を１つ増やす
+                            ' FileAry is reused for each folder. Only the first FileQ entries belong
                             ' to the current one.
-                            ReDim Preserve FileAry(n2 - 1)
-                            FileAry(n2 - 1) = a2     ' ファイル名を取得し、
-                            a2 = Dir()                           ' 次のファイル名を取得します。
+                            ReDim Preserve FileAry(FileQ - 1)
+                            FileAry(FileQ - 1) = DirNam     ' ファイル名を取得し、
+                            DirNam = Dir()                           ' 次のファイル名を取得します。
                         Loop
-                        If IO.Directory.Exists(Ddirw & Fldr(m2 - 1)) = False Then
-                            IO.Directory.CreateDirectory(Ddirw & Fldr(m2 - 1))
+                        If IO.Directory.Exists(Ddirw & Fldr(m - 1)) = False Then
+                            IO.Directory.CreateDirectory(Ddirw & Fldr(m - 1))
                         End If
-                        For n = 1 To n2
+                        For n = 1 To FileQ
                             ' Files inside subfolders keep their names; DstPrim applies only to
                             ' top-level files.
-                            FileCopy(SDrt & Fldr(m2 - 1) & FileAry(n - 1), Ddirw & Fldr(m2 - 1) & FileAry(n - 1))
+                            FileCopy(SDrt & Fldr(m - 1) & FileAry(n - 1), Ddirw & Fldr(m - 1) & FileAry(n - 1))
                         Next n
-                    Next m2
+                    Next m
                 End If
                 '
-                a2 = Dir(SDrt & Fnam, vbNormal)         ' 最初のファイル名を取得します。
-                n2 = 0
-                Do While a2 <> ""               ' この記述は、該当するすべてのファイル名を
-                    n2 += 1                      ' ファイル数を１つ増やす
-                    ReDim Preserve FileAry(n2 - 1)
-                    FileAry(n2 - 1) = a2     ' ファイル名を取得し、
-                    a2 = Dir()                           ' 次のファイル名を取得します。
+                DirNam = Dir(SDrt & Fnam, vbNormal)         ' 最初のファイル名を取得します。
+                FileQ = 0
+                Do While DirNam <> ""               ' この記述は、該当するすべてのファイル名を
+                    FileQ += 1                      ' ファイル数を１つ増やす
+                    ReDim Preserve FileAry(FileQ - 1)
+                    FileAry(FileQ - 1) = DirNam     ' ファイル名を取得し、
+                    DirNam = Dir()                           ' 次のファイル名を取得します。
                 Loop
             Else
-                n2 = 1
+                FileQ = 1
                 ReDim FileAry(0)
                 FileAry(0) = Fnam
             End If
 
-            For n = 1 To n2
+            For n = 1 To FileQ
 
                 CopyF = True
 
@@ -426,7 +423,7 @@ Module mdlSub
                                 ByVal DataType As Short,
                                 ByVal DtMsg As String,
                                 ByVal PsnName As String) As Short
-        Dim RsltMag As String
+        Dim RsltMsg As String
         Dim RsltRsn As String
         Dim Rslt As Short
         Dim CpDrt As String
@@ -469,11 +466,11 @@ Module mdlSub
             DtrName = "保管データの復帰"
             ActWd = "復帰"
         End If
-        RsltMag = "データの" & ActWd & "を中止します。"
+        RsltMsg = "データの" & ActWd & "を中止します。"
 
         DivNo = 0
         ' Format(0, "") gives "0", so CopyDivNo is "Acc0\".
-        CopyDivNo = "Acc" & Format(DivNo, "") & "\"  'folder name
+        CopyDivNo = AccPathHd & Format(DivNo, "") & "\"  'folder name
         Dn = DataPath & CopyDivNo     ' _BUP_
         If CopyType = 2 Then
             YhSDir = DataPath       '   保管データ入力
@@ -605,7 +602,7 @@ Module mdlSub
             frmMsg.MsgOff()
         Catch ex As Exception
             frmMsg.MsgOff()
-            TtlStr = RsltMag & vbCrLf & "(" & ex.Message & ")"
+            TtlStr = RsltMsg & vbCrLf & "(" & ex.Message & ")"
             frmMsg.MsgOK(TtlStr, DtrName, Nothing, 0, 0)
             AllFileCopy = -1
             Exit Function
@@ -615,7 +612,7 @@ Module mdlSub
 
 ' Every cancel and a copy failure end here with a message and -1.
 ProgEnd:
-        TtlStr = RsltMag
+        TtlStr = RsltMsg
         If RsltRsn <> "" Then TtlStr &= vbCrLf & "(" & RsltRsn & ")"
         frmMsg.MsgOK(TtlStr, DtrName, Nothing, 0, 0)
         AllFileCopy = -1
@@ -643,7 +640,7 @@ ProgEnd:
         Dim Path() As String
         '
 
-        sfn = PtName & "PsnName.hhv"
+        sfn = PtName & PsnNameFile
         Erase Path
 
         ' Only the first value read is compared. -1 means nothing could be read.
@@ -679,7 +676,7 @@ ProgEnd:
         Dim CsvFile
         Dim Path(0) As String
         '
-        CsvFile = PtName & "PsnName.hhv"
+        CsvFile = PtName & PsnNameFile
         Path(0) = PsnName
         ' The file holds the single value PsnName.
         Call CsvWrite(CsvFile, Path, "使用者名ファイル", 1, False)
@@ -823,24 +820,24 @@ ProgEnd:
             Return -1
         End If
         '
-        Dim Name121 As Short
+        Dim nm As Short
         Dim n As Short
         Dim i As Short
         'ver.3のデータ用に新規項目IDを追加
         'EV4，EV5分極
-        For Name121 = 0 To 1
-            ItemRegQ(Name121) = ItemRegQOld(Name121)
-            For i = 1 To ItemRecMaxOld(Name121)
-                ItemId(Name121, i - 1) = ItemIdOld(Name121, i - 1)
-                ItemDt(Name121, i - 1) = ItemDtOld(Name121, i - 1)
+        For nm = 0 To 1
+            ItemRegQ(nm) = ItemRegQOld(nm)
+            For i = 1 To ItemRecMaxOld(nm)
+                ItemId(nm, i - 1) = ItemIdOld(nm, i - 1)
+                ItemDt(nm, i - 1) = ItemDtOld(nm, i - 1)
             Next i
             ' Slots past the old maximum, up to ItemDtQ, get an ID equal to their slot number and
             ' an empty name; in group 0, slot 21 gets ID 21.
-            For n = ItemRecMaxOld(Name121) + 1 To ItemDtQ(Name121)
-                ItemId(Name121, n - 1) = n
-                ItemDt(Name121, n - 1) = ""
+            For n = ItemRecMaxOld(nm) + 1 To ItemDtQ(nm)
+                ItemId(nm, n - 1) = n
+                ItemDt(nm, n - 1) = ""
             Next n
-        Next Name121
+        Next nm
 
         '   新ファイルに書き出し
         TblSts = MxItemWrite(NewPath, ItemRegQ, ItemId, ItemDt)
@@ -861,7 +858,7 @@ ProgEnd:
         Dim BrkDnAry(199) As BrkDnType               '*.dat   branch Data
         Dim BrkDnOldAry(69) As BrkDnTypeOld             '*.dat   branch Old Data
 
-        For i = 1 To 200
+        For i = 1 To AllItemDtQ
             BrkDnAry(i - 1).Initialize()
         Next
         For i = 1 To 70
@@ -886,28 +883,27 @@ ProgEnd:
         End If
         ' Defaults are built for all 200 slots first, so the copy below overwrites only the mapped
         ' ones.
-        For Name121 = 1 To 200
-            GetNewBrkDn(BrkDnAry(Name121 - 1))      '新しいデータ・ファイルに書き込めるデータを作る
+        For nm = 1 To AllItemDtQ
+            GetNewBrkDn(BrkDnAry(nm - 1))      '新しいデータ・ファイルに書き込めるデータを作る
         Next
         '旧ファイルから新ファイルにデータを写す
-        Dim Inf7 As Short                                      ' *
         Dim ID As Short
         'ver.3のデータ用に新規項目IDを追加
         'EV4，EV5分極
-        For Name121 = 1 To 70
+        For nm = 1 To 70
             ' Old entries 1 to 20 go to new slots 0 to 19, and old entries 21 to 70 are shifted by
             ' 80. So entry 21 lands in slot 100 and entry 70 in slot 149. Slots 20 to 99 and 150
             ' to 199 keep the defaults built by GetNewBrkDn.
-            If Name121 <= 20 Then
+            If nm <= 20 Then
                 i = 0
             Else
                 i = 80
             End If
-            With BrkDnAry(Name121 - 1 + i)
-                .RegQ = BrkDnOldAry(Name121 - 1).RegQ
-                For ID = 1 To 50
-                    .ID(ID - 1) = BrkDnOldAry(Name121 - 1).ID(ID - 1)
-                    .nam(ID - 1) = BrkDnOldAry(Name121 - 1).nam(ID - 1)
+            With BrkDnAry(nm - 1 + i)
+                .RegQ = BrkDnOldAry(nm - 1).RegQ
+                For ID = 1 To MaxBrkDnQold
+                    .ID(ID - 1) = BrkDnOldAry(nm - 1).ID(ID - 1)
+                    .nam(ID - 1) = BrkDnOldAry(nm - 1).nam(ID - 1)
                 Next
             End With
         Next
@@ -929,7 +925,7 @@ ProgEnd:
         Dim ShopOldAry(69) As ShopTypeOld             '*.dat   branch Old Data
 
         'Convert
-        For i = 1 To 200
+        For i = 1 To AllItemDtQ
             ShopAry(i - 1).Initialize()
         Next
         For i = 1 To 70
@@ -950,24 +946,24 @@ ProgEnd:
                 Return -1
             End If
         End If
-        For Name121 = 1 To 200
-            GetNewShop(ShopAry(Name121 - 1))      '新しいデータ・ファイルに書き込めるデータを作る
+        For nm = 1 To AllItemDtQ
+            GetNewShop(ShopAry(nm - 1))      '新しいデータ・ファイルに書き込めるデータを作る
         Next
         '旧ファイルから新ファイルにデータを写す
-        For Name121 = 1 To 70
+        For nm = 1 To 70
             ' Same mapping as for the breakdown table: old entries 1 to 20 go to slots 0 to 19,
             ' and entries 21 to 70 go to slots 100 to 149. All other slots keep the GetNewShop
             ' defaults.
-            If Name121 <= 20 Then
+            If nm <= 20 Then
                 i = 0
             Else
                 i = 80
             End If
-            With ShopAry(Name121 - 1 + i)
-                .RegQ = ShopOldAry(Name121 - 1).RegQ
-                For Inf7 = 1 To 50
-                    .ID(Inf7 - 1) = ShopOldAry(Name121 - 1).ID(Inf7 - 1)
-                    .nam(Inf7 - 1) = ShopOldAry(Name121 - 1).nam(Inf7 - 1)
+            With ShopAry(nm - 1 + i)
+                .RegQ = ShopOldAry(nm - 1).RegQ
+                For ID = 1 To MaxShopQold
+                    .ID(ID - 1) = ShopOldAry(nm - 1).ID(ID - 1)
+                    .nam(ID - 1) = ShopOldAry(nm - 1).nam(ID - 1)
                 Next
             End With
         Next
@@ -1075,7 +1071,7 @@ ProgEnd:
         Dim BrkDnPath As String
         Dim ShopPath As String
         Dim SnPath As String
-        Dim SrcName As String
+        Dim RsltRsn As String
         Dim DstName As String
         Dim IniData As InitStrct
         Dim Copy5th As String       '第５世代
@@ -1149,7 +1145,7 @@ ProgEnd:
         End If
 
 
-        SrcName = ""
+        RsltRsn = ""
         Try
             Beep()
             If MsgBox("変換･取込み(ｲﾝﾎﾟｰﾄ)を開始します。", MsgBoxStyle.OkCancel) =
@@ -1175,13 +1171,13 @@ ProgEnd:
                         If CopySub("ACCOUNT.elvara", Copy4th, Copy5th, 0, ".hhv") < 0 Then
                             RestoreFolder(Copy5th)
                             AllErr = True
-                            SrcName = "口座情報データのコピーに失敗"
+                            RsltRsn = "口座情報データのコピーに失敗"
                             Exit Do
                         End If
                     Else
                         RestoreFolder(Copy5th)
                         AllErr = True
-                        SrcName = "口座情報ファイルが見つかりません"
+                        RsltRsn = "口座情報ファイルが見つかりません"
                         Exit Do
                     End If
                 End If
@@ -1231,7 +1227,7 @@ ProgEnd:
                             RestoreFolder(Copy5th)
 
                             AllErr = True
-                            SrcName = PrgName5 & "用ﾃﾞｰﾀﾌｫﾙﾀﾞへｺﾋﾟｰ中のｴﾗｰ"
+                            RsltRsn = PrgName5 & "用ﾃﾞｰﾀﾌｫﾙﾀﾞへｺﾋﾟｰ中のｴﾗｰ"
                             Exit Do
                         End If
 
@@ -1267,21 +1263,21 @@ ProgEnd:
                 Catch ex As Exception
                     RestoreFolder(Copy5th)
                     AllErr = True
-                    SrcName = ex.Message
+                    RsltRsn = ex.Message
                     Exit Do
                 End Try
             Loop While False
         Catch ex As Exception
             ' An exception caught here skips RestoreFolder; only the inner handler restores the
             ' folder.
-            SrcName = ex.Message
+            RsltRsn = ex.Message
             AllErr = True
         End Try
 
         If AllErr Then
-            SrcName = "ひとりで家計簿ﾃﾞｰﾀの変換･取込み処理に失敗しました。" & vbCrLf _
-                  & "( " & SrcName & " )"
-            MsgBox(SrcName, vbCritical, "データのインポート")
+            RsltRsn = "ひとりで家計簿ﾃﾞｰﾀの変換･取込み処理に失敗しました。" & vbCrLf _
+                  & "( " & RsltRsn & " )"
+            MsgBox(RsltRsn, vbCritical, "データのインポート")
             Return -1
         End If
 
@@ -1307,7 +1303,7 @@ ProgEnd:
         Dim PI As PsnInfStrct
         Dim SelPsn As Short
 
-        Fnam = ClearPrimName("PsnInf.hhv") & ".elvara"
+        Fnam = ClearPrimName(PsnInfFile) & ".elvara"
         Fnam = LinkPathFile(SyspathOld, Fnam)
 
         '   PsnInf.dat 旧パスから読み込み
@@ -1319,7 +1315,7 @@ ProgEnd:
         If SelPsn < 1 Then Return ""
         ' Choice N gives SyspathOld & "DataN\", so 2 gives "...Data2\". SyspathOld already ends
         ' with a separator.
-        Return (SyspathOld & "Data" & Format(SelPsn, "") & "\")
+        Return (SyspathOld & DataPathHd & Format(SelPsn, "") & "\")
 
 
     End Function

@@ -80,7 +80,7 @@ Module mdlTbl
     Public Function MxItemWrite(FileName As String, _
                                RegQ() As Short, ID(,) As Short, data(,) As String) As Short
         ' The array has one more element than the lines filled. Only p + 1 lines are passed on.
-        Dim buf(((ItemDtQ(0) + ItemDtQ(1)) * 2 + 2) \ 1) As String
+        Dim buf((ItemDtQ(0) + ItemDtQ(1)) * 2 + 2) As String
         Try
             Dim p As Short = 0
             buf(p) = RegQ(0)
@@ -122,7 +122,7 @@ Module mdlTbl
                 FileOpen(fn, FileName, OpenMode.Random, , , Len(SP(0)))
                 '件数チェック
                 Dim lng0 As Integer = fi.Length / Len(SP(0))
-                For i As Short = 1 To 200
+                For i As Short = 1 To AllItemDtQ
                     ' Slots past the end of the file are filled with defaults and written back.
                     ' This grows the file to 200 records, so SP must have at least 200 elements.
                     If i > lng0 Then
@@ -138,8 +138,7 @@ Module mdlTbl
                 ' A missing file is created with 200 default records. The result is 1 so the
                 ' caller can tell a new table from a loaded one.
                 FileOpen(fn, FileName, OpenMode.Random, , , Len(SP(0)))
-                Dim lng0 As Short = 200
-                For i As Short = 1 To lng0
+                For i As Short = 1 To AllItemDtQ
                     GetNewShop(SP(i - 1))
                     FilePut(fn, SP(i - 1), i)
                 Next
@@ -194,7 +193,7 @@ Module mdlTbl
         Dim fn As Integer = FreeFile()
         Try
             FileOpen(fn, FileName, OpenMode.Random, , , Len(sp(0)))
-            For i As Short = 1 To 200
+            For i As Short = 1 To AllItemDtQ
                 FilePut(fn, sp(i - 1), i)
             Next
             FileClose(fn)
@@ -229,7 +228,7 @@ Module mdlTbl
                 FileOpen(fn, FileName, OpenMode.Random, , , Len(BD(0)))
                 '件数チェック
                 Dim lng0 As Integer = fi.Length / Len(BD(0))
-                For i As Short = 1 To 200
+                For i As Short = 1 To AllItemDtQ
                     If i > lng0 Then
                         GetNewBrkDn(BD(i - 1))
                         FilePut(fn, BD(i - 1), i)
@@ -242,8 +241,7 @@ Module mdlTbl
             Else
                 '空ファイルの作成
                 FileOpen(fn, FileName, OpenMode.Random, , , Len(BD(0)))
-                Dim lng0 As Short = 200
-                For i As Short = 1 To lng0
+                For i As Short = 1 To AllItemDtQ
                     GetNewBrkDn(BD(i - 1))
                     FilePut(fn, BD(i - 1), i)
                 Next
@@ -292,7 +290,7 @@ Module mdlTbl
         Dim fn As Integer = FreeFile()
         Try
             FileOpen(fn, FileName, OpenMode.Random, , , Len(BD(0)))
-            For i As Short = 1 To 200
+            For i As Short = 1 To AllItemDtQ
                 FilePut(fn, BD(i - 1), i)
             Next
             FileClose(fn)
@@ -316,9 +314,9 @@ Module mdlTbl
     End Function
     Public Sub GetNewBrkDn(ByRef BD As BrkDnType)
         ' IDs run 1 to 100 in slot order. Names are space-filled to 40 characters.
-        For i As Short = 1 To 100
+        For i As Short = 1 To MaxBrkDnQ
             BD.ID(i - 1) = i
-            BD.nam(i - 1) = Space(40)
+            BD.nam(i - 1) = Space(BrkDnLen)
         Next
         ' RegQ is 1 because only the first slot, "その他", holds a name.
         BD.RegQ = 1
@@ -326,27 +324,27 @@ Module mdlTbl
     End Sub
     Public Sub GetNewShop(ByRef sp As ShopType)
         ' IDs run 1 to 100 in slot order. Names are space-filled to 30 characters.
-        For i As Short = 1 To 100
+        For i As Short = 1 To MaxShopQ
             sp.ID(i - 1) = i
-            sp.nam(i - 1) = Space(30)
+            sp.nam(i - 1) = Space(ShopLen)
         Next
         sp.RegQ = 1
         sp.nam(0) = "その他"
     End Sub
     Public Sub GetNewBrkDnOld(ByRef BD As BrkDnTypeOld)
         ' The old format holds 50 slots instead of 100.
-        For i As Short = 1 To 50
+        For i As Short = 1 To MaxBrkDnQold
             BD.ID(i - 1) = i
-            BD.nam(i - 1) = Space(40)
+            BD.nam(i - 1) = Space(BrkDnLen)
         Next
         BD.RegQ = 1
         BD.nam(0) = "その他"
     End Sub
     Public Sub GetNewShopOld(ByRef SP As ShopTypeOld)
         ' The old format holds 50 slots instead of 100.
-        For i As Short = 1 To 50
+        For i As Short = 1 To MaxShopQold
             SP.ID(i - 1) = i
-            SP.nam(i - 1) = Space(30)
+            SP.nam(i - 1) = Space(ShopLen)
         Next
         SP.RegQ = 1
         SP.nam(0) = "その他"
