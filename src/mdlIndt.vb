@@ -110,7 +110,7 @@ Module mdlIndt
             Do
                 Blnc = frmNumBd.NumBdInput("初期残高を入力して[Enter]", -1, -1, -1, -1)
                 If Blnc = -1 Then Return -1
-                If Blnc < 0 Or Blnc > 999999999 Then
+                If Blnc < 0 Or Blnc > MaxMoney Then
                     frmMsg.MsgOK("入力内容が異常です", "初期残高入力", Nothing, 0, 0)
                 Else
                     Exit Do
@@ -160,7 +160,7 @@ Module mdlIndt
         End With
         Grid = Nothing
 
-        InDataStart = ToGrid
+        InDataStart = 0
 
     End Function
 
@@ -173,12 +173,10 @@ Module mdlIndt
             ' Column widths are saved to the init file only when one has changed.
             If IT.IoItWidthInitF = 0 Then
                 Dim Grid As DataGrid = frmMain.dGrid
-                Dim WidthOfGridColumn As DataGridLength
                 Dim chngF As Short
 
                 For II = 0 To 9
-                    WidthOfGridColumn = Grid.Columns.Item(II).Width
-                    WW = WidthOfGridColumn.Value
+                    WW = Grid.Columns.Item(II).Width.Value
                     If WW <> IT.IoItWidth(II) Then
                         IT.IoItWidth(II) = WW
                         chngF = 1
@@ -217,7 +215,7 @@ Module mdlIndt
                 End If
             End If
 
-            InDataEnd = ToGrid
+            InDataEnd = 0
         Loop While False
     End Function
 
@@ -276,7 +274,7 @@ Module mdlIndt
 
                 frmMain.NonScrlF = True
 
-                Grid205.DG_InitialSet(Grid, 0, NvColQ, ToGrid)
+                Grid205.DG_InitialSet(Grid, 0, NvColQ, 0)
                 Dim CharTextF As Boolean = False
                 ' Widths are measured from the header text plus 5 when no widths were saved or any
                 ' saved width is below 2.
@@ -302,16 +300,16 @@ Module mdlIndt
                     If CharTextF Then
                         Call GetStringSize(Grid, MX.ItName(II), .FontFamily, CInt(.FontSize), LL, LW, FontStyle)
                         ColumnWidthList(II) = LW + 5
-                        If II = Grid205.DG_GetColNm(9) Then ColumnWidthList(II) += 5
+                        If II = Grid205.DG_GetColNm(BlncNm) Then ColumnWidthList(II) += 5
                     Else
                         ColumnWidthList(II) = IT.IoItWidth(II)
                     End If
 
                     If II < Grid205.DG_FixedLeftCols Then
                     Else
-                        ' Columns after 3 and before 7 (item, note, shop) are left-aligned; all
-                        ' other data columns are right-aligned.
-                        If II > Grid205.DG_GetColNm(3) And II < Grid205.DG_GetColNm(7) Then
+                        ' Columns after DayNm and before InMoneyNm (item, note, shop) are
+                        ' left-aligned; all other data columns are right-aligned.
+                        If II > Grid205.DG_GetColNm(DayNm) And II < Grid205.DG_GetColNm(InMoneyNm) Then
                             DS(II) = CType(frmMain.Resources("TextLeftStyle"), Style)
                         Else
                             DS(II) = CType(frmMain.Resources("TextRightStyle"), Style)
@@ -328,7 +326,7 @@ Module mdlIndt
                 EdtinF(MX.ItemQ) = True
                 EdtinF(MX.ItemQ + 1) = True
                 Grid205.DG_MatrixSet( _
-                Grid, MX.MaxDataQ + DummyDataQ, MX.ItemQ + NvColQ, MX.ItName, ToGrid, ColumnWidthList, DS, 25, 31, EdtinF)
+                Grid, MX.MaxDataQ + DummyDataQ, MX.ItemQ + NvColQ, MX.ItName, 0, ColumnWidthList, DS, 25, 31, EdtinF)
 
                 .SelectionMode = DataGridSelectionMode.Single
                 .Visibility = Visibility.Visible
@@ -359,8 +357,8 @@ Module mdlIndt
         DR.Item(3) = RTrim(ELVARA.Item)
         DR.Item(4) = RTrim(ELVARA.BrkDn)
         DR.Item(5) = RTrim(ELVARA.ShopName)
-        DR.Item(6) = CnvMoney(Format(ELVARA.InMoney), ToGrid)
-        DR.Item(7) = CnvMoney(Format(ELVARA.OutMoney), ToGrid)
+        DR.Item(6) = CnvMoney(Format(ELVARA.InMoney), ToMoney)
+        DR.Item(7) = CnvMoney(Format(ELVARA.OutMoney), ToMoney)
         DR.Item(8) = CnvMoney(Format(ELVARA.Blnc), ToMoney0)
         If ELVARA.AccFlag = 0 Then
             DR.Item(9) = ""
@@ -416,28 +414,25 @@ Module mdlIndt
     Private Sub GetInData(ByVal nm As Short, ByRef ELVARA As ElvaraStrct)
         Dim II As Short
         Dim Offset As Integer
-        Dim Rows As DataTable
         Dim wRow As DataRow
 
-        Rows = Grid205.DG_Table
         ' The column index is field number minus Offset, that is DG_GetColNm(1) + field - 1. The
         ' year comes back as two digits, so 2000 is added.
         Offset = 1 - Grid205.DG_GetColNm(1)
         II = Grid205.DG_GetRowNm(nm)
         wRow = Grid205.DG_Table.Rows(II)
 
-        ELVARA.year = Val(wRow(1 - Offset)) + 2000
-        ELVARA.Month = Val(wRow(2 - Offset))
-        ELVARA.day = Val(wRow(3 - Offset))
-        ELVARA.Item = wRow(4 - Offset)
-        ELVARA.BrkDn = wRow(5 - Offset)
-        ELVARA.ShopName = wRow(6 - Offset)
-        ELVARA.InMoney = Val(CnvMoney(wRow(7 - Offset), FromMoney))
-        ELVARA.OutMoney = Val(CnvMoney(wRow(8 - Offset), FromMoney))
-        ELVARA.Blnc = Val(CnvMoney(wRow(9 - Offset), FromMoney))
-        ELVARA.AccFlag = Val(wRow(10 - Offset))
-        ELVARA.AccLink = Val(wRow(11 - Offset))
-        Rows = Nothing
+        ELVARA.year = Val(wRow(YearNm - Offset)) + 2000
+        ELVARA.Month = Val(wRow(MonthNm - Offset))
+        ELVARA.day = Val(wRow(DayNm - Offset))
+        ELVARA.Item = wRow(ItemNm - Offset)
+        ELVARA.BrkDn = wRow(BrkDnNm - Offset)
+        ELVARA.ShopName = wRow(ShopNm - Offset)
+        ELVARA.InMoney = Val(CnvMoney(wRow(InMoneyNm - Offset), FromMoney))
+        ELVARA.OutMoney = Val(CnvMoney(wRow(OutMoneyNm - Offset), FromMoney))
+        ELVARA.Blnc = Val(CnvMoney(wRow(BlncNm - Offset), FromMoney))
+        ELVARA.AccFlag = Val(wRow(AccFlagNm - Offset))
+        ELVARA.AccLink = Val(wRow(AccLinkNm - Offset))
     End Sub
 
     ''' <summary>
@@ -480,10 +475,10 @@ Module mdlIndt
         Dim KK, cx, cy As Short
 
 
-        Msg(1) = "  入力内容が異常です。"
-        Msg(2) = "　　日付が異常です。　"
-        Msg(3) = "データ登録の開始日付より前の日付は入力できません。"
-        Msg(4) = "金額が異常です。( 金額の範囲は 0～" & ConvGenToCur(New String("9"c, 9), ToMoney) & " )"
+        Msg(InDtErr) = "  入力内容が異常です。"
+        Msg(DateErr) = "　　日付が異常です。　"
+        Msg(DateOldErr) = "データ登録の開始日付より前の日付は入力できません。"
+        Msg(MoneyErr) = "金額が異常です。( 金額の範囲は 0～" & ConvGenToCur(New String("9"c, 9), ToMoney) & " )"
         Msg(6) = "試用モードでは" & Format(20S) & "日までしか入力できません。"
 
         cx = Grid205.DG_GetDataX(col)
@@ -497,14 +492,14 @@ Module mdlIndt
         CC = Check1(Grid, dt, col, row, ReReadF)
         If CC = -1 Then
             CheckInData = -1
-        ElseIf CC = 7 Then
+        ElseIf CC = BlncChange Then
             CheckInData = 3
             InDtChngF = True
-        ElseIf CC = 5 Then
+        ElseIf CC = OverErr Then
             ElvaraReadOverErr()
             ' After the row-limit message, the date columns (cx 1 to 3) are still accepted; other
             ' columns are cancelled.
-            If cx > 3 Then
+            If cx > DayNm Then
                 CheckInData = -1
             Else
                 CheckInData = 0
@@ -538,11 +533,11 @@ Module mdlIndt
         Static BW As String
         Static BWRow As Integer = -1
         Dim DateS As String
-        Dim iDd, iDd1, iDd2 As Integer
-        Dim YY, MM, yyW As Short
+        Dim iDd, AdjMoney As Integer
+        Dim ReReadPos, MM, yyW As Short
         Dim BtnNm1() As String = {"は　い", "変更中止"}
         Dim KK As Short
-        Dim AW, NW, DW, BlncW, CalcW As String
+        Dim YrW, MtW, DyW, BlncW, CalcW As String
         Dim cx, cy, EndRowX As Short
         Dim BackL As Short
         Dim FrontL As Short
@@ -552,11 +547,11 @@ Module mdlIndt
 
         ' Result codes match the Msg() index in CheckInData: 2 bad date, 3 before the start date,
         ' 4 bad amount, 5 over the row limit, 6 demo limit, 7 balance adjusted, -1 cancelled.
-        Check1 = ToGrid
+        Check1 = 0
         cx = Grid205.DG_GetDataX(col)
         cy = Grid205.DG_GetDataY(row)
         If cy > IT.MaxOnDataQ Then
-            Check1 = 5
+            Check1 = OverErr
             Exit Function
         End If
 
@@ -570,35 +565,35 @@ Module mdlIndt
                 ' A two-digit year from 0 to 80 means 2000 to 2080, and it may not fall before the
                 ' year of BaseDate.
                 If Val(dt) < 0 Or Val(dt) > 80 Then
-                    Check1 = 2
+                    Check1 = DateErr
                 ElseIf Val(dt) + 2000 < Val(Left(BaseDate, 4)) Then
-                    Check1 = 3
+                    Check1 = DateOldErr
                 End If
                 ' PreSortF is only ever set here, never cleared, so one out-of-order date keeps it
                 ' True.
-                If Check1 = ToGrid And frmMain.PreSortF = False Then frmMain.PreSortF = CheckDateSort(Grid, dt, row, col)
+                If Check1 = 0 And frmMain.PreSortF = False Then frmMain.PreSortF = CheckDateSort(Grid, dt, row, col)
                 BW = Grid.Items.Item(row).Item(col) : BWRow = row
             Case MonthNm
                 If Val(dt) < 1 Or Val(dt) > 12 Then
-                    Check1 = 2
+                    Check1 = DateErr
                 Else
-                    AW = Grid.Items.Item(row).Item(col - 1)
-                    If (Val(AW) + 2000) * 100 + Val(dt) < Val(Left(BaseDate, 6)) Then
-                        Check1 = 3
+                    YrW = Grid.Items.Item(row).Item(col - 1)
+                    If (Val(YrW) + 2000) * 100 + Val(dt) < Val(Left(BaseDate, 6)) Then
+                        Check1 = DateOldErr
                     End If
                 End If
                 If Check1 = 0 Then
-                    YY = CheckReReadDate(Val(AW) + 2000, Val(dt))
+                    ReReadPos = CheckReReadDate(Val(YrW) + 2000, Val(dt))
 
                     ' When the block reaches the end of the data, nothing is reloaded. The user is
                     ' asked only if the month is more than two months after the shown end date;
                     ' with an end of 2024/05, an entry of 2024/08 asks.
-                    If YY = 1 And Math.Abs(DataPosF) = 2 Then
+                    If ReReadPos = 1 And Math.Abs(DataPosF) = 2 Then
                         ReReadF = 0
                         yyW = ElvaraInf.DspYear2
                         MM = ElvaraInf.DspMonth2
                         AddSubMonth(yyW, MM, 2)
-                        If CmpYrMt(yyW, MM, Val(AW) + 2000, Val(dt)) < 0 Then
+                        If CmpYrMt(yyW, MM, Val(YrW) + 2000, Val(dt)) < 0 Then
                             KK = frmMsg.MsgYesNo("この年月のデータを入力しますか？", MX.DataName, Nothing, 0, 0, 0)
                             If KK Then
                                 ' ReReadF: -1 cancel, 0 no reload needed, 1 another block was
@@ -608,13 +603,13 @@ Module mdlIndt
                             End If
                         End If
                     Else
-                        If YY <> 0 Then
+                        If ReReadPos <> 0 Then
                             KK = frmMsg.MsgYesNo("この年月のデータを入力しますか？", MX.DataName, Nothing, 0, 0, 0)
                             If KK Then
                                 ReReadF = -1        'BtnCancel
                             Else
                                 ReReadF = 0         'BtnOK
-                                If YY < 0 Then
+                                If ReReadPos < 0 Then
                                     Dim SS As String = "この年月のデータのブロックを読み込みます。" & vbCrLf & _
                                     "その位置で(訂正でなくて)新規入力する場合は" & vbCrLf & _
                                     "[編集]の[現在行の前に１行挿入する]を使ってデータ入力してください。" & vbCrLf & vbCrLf & _
@@ -624,7 +619,7 @@ Module mdlIndt
                                 End If
                                 If ReReadF = 0 Then
                                     If BWRow = row Then Grid.Items.Item(row).Item(col - 1) = BW
-                                    KK = frmMain.ReReadIoData(0, Val(AW) + 2000, Val(dt))
+                                    KK = frmMain.ReReadIoData(0, Val(YrW) + 2000, Val(dt))
                                     If KK < 0 Then
                                         ReReadF = -1
                                     Else
@@ -651,22 +646,22 @@ Module mdlIndt
                         If cy > NowDtQ And RTrim(dt) = "" Then
                             ReReadF = -1
                         Else
-                            Check1 = 2
+                            Check1 = DateErr
                         End If
                     Else
-                        AW = Grid.Items.Item(row).Item(col - 2)
-                        NW = Grid.Items.Item(row).Item(col - 1)
+                        YrW = Grid.Items.Item(row).Item(col - 2)
+                        MtW = Grid.Items.Item(row).Item(col - 1)
                         ' Builds a yyyymmdd number, for example year 24, month 2, day 30 gives
                         ' 20240230. CheckDate rejects it, and BaseDate sets the earliest date that
                         ' may be entered.
-                        iDd = (Val(AW) + 2000) * 10000 + Val(NW) * 100 + Val(dt)
+                        iDd = (Val(YrW) + 2000) * 10000 + Val(MtW) * 100 + Val(dt)
                         DateS = DateConv(Format(iDd, "00000000"), "-")
                         If CheckDate(DateS) < 0 Then
-                            Check1 = 2
+                            Check1 = DateErr
                         ElseIf iDd < Val(BaseDate) Then
-                            Check1 = 3
+                            Check1 = DateOldErr
                         ElseIf cy <= NowDtQ Then
-                            Call DspDateReOn(Val(AW) + 2000, Val(NW), Val(dt))
+                            Call DspDateReOn(Val(YrW) + 2000, Val(MtW), Val(dt))
                         ElseIf cy > NowDtQ + 1 Then
 
                         End If
@@ -678,11 +673,11 @@ Module mdlIndt
                     ColChngF = False
                     CalcW = CalcMoney(dt)
                     If Trim(CalcW) <> "" And Not IsNumeric(CalcW) Then
-                        Check1 = 4
+                        Check1 = MoneyErr
                         Exit Do
                     End If
-                    If Val(CalcW) < 0 Or Val(CalcW) > Val(New String("9"c, 9)) Then
-                        Check1 = 4
+                    If Val(CalcW) < 0 Or Val(CalcW) > MaxMoney Then
+                        Check1 = MoneyErr
                     ElseIf Val(CalcW) = 0 Then
                         dt = CalcW
                         ' A zero amount on the first empty row after the data is ignored, so no
@@ -700,11 +695,11 @@ Module mdlIndt
                         If cy = NowDtQ + 1 Then
                             NowDtQ += 1
                             BaseL = cx - 1
-                            AW = Grid.Items.Item(row).Item(col - BaseL)       '年
-                            NW = Grid.Items.Item(row).Item(col - BaseL + 1)
-                            DW = Grid.Items.Item(row).Item(col - BaseL + 2)
+                            YrW = Grid.Items.Item(row).Item(col - BaseL)       '年
+                            MtW = Grid.Items.Item(row).Item(col - BaseL + 1)
+                            DyW = Grid.Items.Item(row).Item(col - BaseL + 2)
 
-                            Call DspDateReOn(Val(AW) + 2000, Val(NW), Val(DW))
+                            Call DspDateReOn(Val(YrW) + 2000, Val(MtW), Val(DyW))
                         End If
                         ' Entering income clears expense and the other way round, so a row never
                         ' holds both amounts.
@@ -726,20 +721,20 @@ Module mdlIndt
                 End If
             Case BlncNm                                         '残高欄入力の処理
                 BlncW = CnvMoney(Grid.Items.Item(row).Item(col), FromMoney)
-                ' iDd1 is the new balance minus the shown one. For example, shown 10,000 and
+                ' AdjMoney is the new balance minus the shown one. For example, shown 10,000 and
                 ' entered 12,500 gives +2,500, which is booked as "unknown income" on a new row
                 ' below with the same date.
-                iDd1 = Val(dt) - Val(BlncW)                         ' 修正しようとしている金額を計算
-                If iDd1 <> 0 Then                                   ' 修正金額がある場合残高調整処理を行う
+                AdjMoney = Val(dt) - Val(BlncW)                         ' 修正しようとしている金額を計算
+                If AdjMoney <> 0 Then                                   ' 修正金額がある場合残高調整処理を行う
 
                     Beep()
                     KK = frmMsg.Msg205(2, BtnNm1, "残高を変更(残高調整)しますか？", MX.DataName)
                     If KK Then          '残高変更しない
-                        Check1 = -1
+                        Check1 = BlncCancel
                     Else                '残高の変更（入金・出金を調整する項目登録）
-                        AW = Grid.Items.Item(row).Item(Grid205.DG_GetColNm(1))
-                        NW = Grid.Items.Item(row).Item(Grid205.DG_GetColNm(2))
-                        DW = Grid.Items.Item(row).Item(Grid205.DG_GetColNm(3))
+                        YrW = Grid.Items.Item(row).Item(Grid205.DG_GetColNm(YearNm))
+                        MtW = Grid.Items.Item(row).Item(Grid205.DG_GetColNm(MonthNm))
+                        DyW = Grid.Items.Item(row).Item(Grid205.DG_GetColNm(DayNm))
 
                         ' When |DataPosF| is 2, one more row below the data is shifted down as
                         ' well.
@@ -754,24 +749,24 @@ Module mdlIndt
                         NowDtQ += 1
 
                         Grid.Items.Item(row + 1).Item(col) = CnvMoney(dt, ToMoney0)
-                        If iDd1 > 0 Then
-                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(7)) = CnvMoney(Format(iDd1), ToMoney)
-                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(4)) = "不明な入金"
+                        If AdjMoney > 0 Then
+                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(InMoneyNm)) = CnvMoney(Format(AdjMoney), ToMoney)
+                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(ItemNm)) = "不明な入金"
                         Else
-                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(8)) = CnvMoney(Format(iDd1 * -1), ToMoney)
-                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(4)) = "不明な出金"
+                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(OutMoneyNm)) = CnvMoney(Format(AdjMoney * -1), ToMoney)
+                            Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(ItemNm)) = "不明な出金"
                         End If
-                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(1)) = AW
-                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(2)) = NW
-                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(3)) = DW
-                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(5)) = "残高調整"
+                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(YearNm)) = YrW
+                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(MonthNm)) = MtW
+                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(DayNm)) = DyW
+                        Grid.Items.Item(row + 1).Item(Grid205.DG_GetColNm(BrkDnNm)) = "残高調整"
 
                         Call SetBlnc(Grid, row)
                         ' The edited row keeps its old balance. The new row inserted below carries
-                        ' the adjustment, and code 7 tells CheckInData (as result 3) that an
+                        ' the adjustment, and BlncChange (7) tells CheckInData (as result 3) that an
                         ' adjustment happened.
                         dt = BlncW
-                        Check1 = 7
+                        Check1 = BlncChange
                     End If
                 End If
             Case Else
@@ -799,11 +794,11 @@ Module mdlIndt
             Month = RTrim(.Items.Item(row).Item(BaseCol + 1))
             day = RTrim(.Items.Item(row).Item(BaseCol + 2))
             Select Case Grid205.DG_GetDataX(col)
-                Case 1
+                Case YearNm
                     Year = dt
-                Case 2
+                Case MonthNm
                     Month = dt
-                Case 3
+                Case DayNm
                     day = dt
             End Select
             ' If any part of the date is blank, the order is not checked.
@@ -934,8 +929,8 @@ Module mdlIndt
         InitialElvara(ELVARA1)
         InitialElvara(ELVARA2)
 
-        ELVARA1.year = 8888
-        ELVARA2.year = 9999
+        ELVARA1.year = DelYear
+        ELVARA2.year = DlmtYear
         For I = StartRec To LastRec - 1
             ElvaraBinaryWrite(flnm, I, ELVARA1)
         Next I
@@ -973,7 +968,7 @@ Module mdlIndt
 
         ' The count is in whole records only; any partial record left at the end of the file is
         ' not counted.
-        RecQ = LOF(flnm) \ 108
+        RecQ = LOF(flnm) \ ElvaraRecLen
 
         Return RecQ
     End Function
@@ -986,13 +981,13 @@ Module mdlIndt
     Public Sub ElvaraBinaryWrite(ByVal flnm As Integer, ByVal rec As Integer, ByRef dt As ElvaraStrct)
         Dim FilePos As Integer
 
-        FilePos = (rec - 1) * 108 + 1
+        FilePos = (rec - 1) * ElvaraRecLen + 1
         FilePut(flnm, dt.year, FilePos)
         FilePut(flnm, dt.Month)
         FilePut(flnm, dt.day)
-        FilePut(flnm, LeftAsc(dt.Item, 20), -1, False)
-        FilePut(flnm, LeftAsc(dt.BrkDn, 40), -1, False)
-        FilePut(flnm, LeftAsc(dt.ShopName, 30), -1, False)
+        FilePut(flnm, LeftAsc(dt.Item, ItemLen), -1, False)
+        FilePut(flnm, LeftAsc(dt.BrkDn, BrkDnLen), -1, False)
+        FilePut(flnm, LeftAsc(dt.ShopName, ShopLen), -1, False)
         FilePut(flnm, dt.InMoney)
         FilePut(flnm, dt.OutMoney)
         FilePut(flnm, dt.Blnc)
@@ -1006,7 +1001,7 @@ Module mdlIndt
     Public Sub ElvaraBinaryRead(ByVal flnm As Integer, ByVal rec As Integer, ByRef dt As ElvaraStrct)
         Dim FilePos As Integer
 
-        FilePos = (rec - 1) * 108 + 1
+        FilePos = (rec - 1) * ElvaraRecLen + 1
         FileGet(flnm, dt.year, FilePos)
         FileGet(flnm, dt.Month)
         FileGet(flnm, dt.day)
@@ -1014,18 +1009,18 @@ Module mdlIndt
 
         ' FileGet fills a string only up to its current length, so each buffer is first set to its
         ' field width. The position is then moved forward by that same width by hand.
-        dt.Item = New String(" "c, 20)
+        dt.Item = New String(" "c, ItemLen)
         FileGet(flnm, dt.Item, FilePos, False)
-        dt.Item = LeftAsc(dt.Item, 20)
-        FilePos += 20
-        dt.BrkDn = New String(" "c, 40)
+        dt.Item = LeftAsc(dt.Item, ItemLen)
+        FilePos += ItemLen
+        dt.BrkDn = New String(" "c, BrkDnLen)
         FileGet(flnm, dt.BrkDn, FilePos, False)
-        dt.BrkDn = LeftAsc(dt.BrkDn, 40)
-        FilePos += 40
-        dt.ShopName = New String(" "c, 30)
+        dt.BrkDn = LeftAsc(dt.BrkDn, BrkDnLen)
+        FilePos += BrkDnLen
+        dt.ShopName = New String(" "c, ShopLen)
         FileGet(flnm, dt.ShopName, FilePos, False)
-        dt.ShopName = LeftAsc(dt.ShopName, 30)
-        FilePos += 30
+        dt.ShopName = LeftAsc(dt.ShopName, ShopLen)
+        FilePos += ShopLen
         FileGet(flnm, dt.InMoney, FilePos)
         FileGet(flnm, dt.OutMoney)
         FileGet(flnm, dt.Blnc)
@@ -1315,7 +1310,7 @@ Module mdlIndt
         WriteQ = 0
         Dim MinYear As Short = 9999
         Dim MaxYear As Short = 0
-        Dim Zeni As Short = 0
+        Dim RetCd As Short = 0
 
         With ElvaraInf
             SS = Dir(.InfHead & "*" & .InfPrim)
@@ -1337,7 +1332,7 @@ Module mdlIndt
                 AA = ElvaraInfRead(ElvaraInf, (BB - .FstYear) + 1)
                 If AA = 0 Then Call ElvaraInfSub(BB, WriteQ, ElvaraInf)
                 ' A year file that cannot be read fails the whole read; a missing one is skipped.
-                If AA < 0 Then Zeni = AA
+                If AA < 0 Then RetCd = AA
             Next BB
 K222:
 
@@ -1352,7 +1347,7 @@ K222:
                     ' NowYear and NowMonth at 0, gives LstDay from the last record it returns.
                     AA = ElvaraRead(ElvaraInf, ReadQ, ELVARA, 1)
                     If AA Then
-                        Zeni = AA
+                        RetCd = AA
                         Exit Do
                     End If
 
@@ -1363,7 +1358,7 @@ K222:
                     .NowMonthQ = 1
                     AA = ElvaraRead(ElvaraInf, ReadQ, ELVARA, 1)
                     If AA Then
-                        Zeni = AA
+                        RetCd = AA
                         Exit Do
                     End If
 
@@ -1384,7 +1379,7 @@ K222:
                     For Rec = 1 To 12
                         ' With no data, every month of year slot 0 starts empty with room for 500
                         ' records.
-                        .IoInf(0, Rec - 1).MaxRec = 500
+                        .IoInf(0, Rec - 1).MaxRec = FstMaxRec
                         .IoInf(0, Rec - 1).DataQ = 0
                     Next Rec
                     .DataQ(0) = 0
@@ -1395,10 +1390,10 @@ K222:
             Loop
         End With
         ' Only negative results show a message; a positive result is returned without one.
-        If Zeni < 0 Then
+        If RetCd < 0 Then
             frmMsg.MsgOK("入出金ﾃﾞｰﾀの読込みに失敗しました。", "入出金データの読込み", Nothing, 0, 0)
         End If
-        Return Zeni
+        Return RetCd
     End Function
 
     Public Sub CreateElvaraInf(ByRef ElvaraInf As ElvaraInfStrct)
@@ -1419,8 +1414,7 @@ K222:
         Dim Flnm As Short = 0
         Dim ReadQ As Short
         Dim II As Short
-        Dim AA() As Integer
-        Dim Zeni As Short
+        Dim RetCd As Short
 
         Readfile = ElvaraInf.InfHead & Format(YrNm + ElvaraInf.FstYear - 1, "0000") & ElvaraInf.InfPrim
 
@@ -1436,18 +1430,16 @@ K222:
                 For II = 1 To ReadQ
                     FileGet(Flnm, ElvaraInf.IoInf(YrNm - 1, II - 1), II)
                 Next II
-                AA = New Integer() {Flnm}
-                FileClose(AA)
-                Zeni = 0
+                FileClose(Flnm)
+                RetCd = 0
             Else
-                Zeni = 1
+                RetCd = 1
             End If
         Catch ex As System.Exception
-            AA = New Integer() {Flnm}
-            FileClose(AA)
-            Zeni = -1
+            FileClose(Flnm)
+            RetCd = -1
         End Try
-        Return Zeni
+        Return RetCd
     End Function
 
     '*******************************************************************************/
@@ -1460,7 +1452,6 @@ K222:
         Dim YrWriteFile As String
         Dim Flnm As Integer = FreeFile()
         Dim RecLen As Short
-        Dim AA() As Integer
 
         YrWriteFile = ElvaraInf.InfHead & Format(YrNm + ElvaraInf.FstYear - 1, "0000") & ElvaraInf.InfPrim
         RecLen = Len(ElvaraInf.IoInf(YrNm - 1, 0))
@@ -1470,12 +1461,10 @@ K222:
             For Nm = 1 To 12
                 FilePut(Flnm, ElvaraInf.IoInf(YrNm - 1, Nm - 1), Nm)
             Next Nm
-            AA = New Integer() {Flnm}
-            FileClose(AA)
+            FileClose(Flnm)
             Return 0
         Catch oExcept As System.Exception
-            AA = New Integer() {Flnm}
-            FileClose(AA)
+            FileClose(Flnm)
             Dim MsgS As String = "入出金情報ファイルの書込みに失敗しました。"
 
             frmMsg.MsgOK(MsgS, "入出金情報ファイルの書込み", Nothing, 0, 0)
@@ -1527,10 +1516,10 @@ K222:
         MX.DelChr = ""
         ReDim MX.ItSpc(ItemQ - 1)
 
-        ReDim MX.ItName(ItemQ - 1 + 2)
+        ReDim MX.ItName(ItemQ - 1 + NvColQ)
         ReDim MX.ItKflg(ItemQ - 1)
         ReDim MX.ItCheck(ItemQ - 1, 1)
-        ReDim MX.LineName(MX.MaxDataQ + 5 - 1)
+        ReDim MX.LineName(MX.MaxDataQ + DummyDataQ - 1)
         II = 0      '１行目
 
         MX.ItSpc(II) = 2
@@ -1548,17 +1537,17 @@ K222:
         MX.ItCheck(II, 0) = "0" : MX.ItCheck(II, 1) = "31"
         MX.ItKflg(II) = 3
         II += 1
-        MX.ItSpc(II) = 20                   ' 項目名  20
+        MX.ItSpc(II) = ItemLen                   ' 項目名  20
         MX.ItName(II) = " 　項　目　名      "
         MX.ItCheck(II, 0) = "" : MX.ItCheck(II, 1) = ""
         MX.ItKflg(II) = 1
         II += 1
-        MX.ItSpc(II) = 40                   ' 内訳欄     40
+        MX.ItSpc(II) = BrkDnLen                   ' 内訳欄     40
         MX.ItName(II) = "  内 訳・備 考       "
         MX.ItCheck(II, 0) = "" : MX.ItCheck(II, 1) = ""
         MX.ItKflg(II) = 1
         II += 1
-        MX.ItSpc(II) = 30                   ' 店名・会社名欄     30
+        MX.ItSpc(II) = ShopLen                   ' 店名・会社名欄     30
         MX.ItName(II) = "  店名・相手先     "
         MX.ItCheck(II, 0) = "" : MX.ItCheck(II, 1) = ""
         MX.ItKflg(II) = 1
@@ -1578,11 +1567,11 @@ K222:
         MX.ItCheck(II, 0) = "0" : MX.ItCheck(II, 1) = "10000000"
         MX.ItKflg(II) = 3        'フラグ＝数字
 
-        For JJ = 1 To 2     '追加２項目
+        For JJ = 1 To NvColQ     '追加２項目
             II += 1
             MX.ItName(II) = ""
         Next JJ
-        For KK = 1 To MX.MaxDataQ + 5                 '行ﾗﾍﾞﾙ設定
+        For KK = 1 To MX.MaxDataQ + DummyDataQ                 '行ﾗﾍﾞﾙ設定
             If KK > MX.MaxDataQ Then
                 MX.LineName(KK - 1) = "*"
             Else
@@ -1600,9 +1589,6 @@ K222:
     Public Function CnvMoney(ByVal dt As String, ByVal flag As Short) As String
 
 
-        Dim cc As Short = MoneySp
-        Dim TB1 As String
-        Dim ZZ As Integer
 
         ' ToMoney uses "#,#", which shows 0 as an empty string, so zero amounts appear blank.
         ' ToMoney0 always shows digits and right-aligns to MoneySp + 2 = 11 characters; for
@@ -1610,9 +1596,7 @@ K222:
         If flag = ToMoney Then
             CnvMoney = Format(Val(dt), "#,#")
         ElseIf flag = ToMoney0 Then
-            TB1 = Format(Val(dt), "#,0")
-            ZZ = cc + 2
-            CnvMoney = RightAsc(TB1, ZZ)
+            CnvMoney = RightAsc(Format(Val(dt), "#,0"), MoneySp + 2)
 
         Else
             CnvMoney = Format(dt, "General Number")
@@ -1652,28 +1636,25 @@ K222:
     ''' balance (9) shows 0 while amounts 7 and 8 show blank, and text fields are right-trimmed.
     ''' </summary>
     Public Function CnvInData(ByVal nm As Short, ByVal dtx As String, ByVal flag As Short) As String
-        Dim PP, TW As String
-        Dim LL As Integer
+        Dim PP As String
         PP = ""
         dtx = RTrim(dtx)
         Select Case nm
-            Case 1
+            Case YearNm
                 If flag = ToGrid Then
                     PP = Format(Val(dtx), "00")
                 Else
                     PP = Trim(dtx)
                 End If
-            Case 2, 3
+            Case MonthNm, DayNm
                 If flag = ToGrid Then
-                    TW = Format(Val(dtx))
-                    LL = 2
-                    PP = RightAsc(TW, LL)
+                    PP = RightAsc(Format(Val(dtx)), 2)
                 Else
                     PP = Trim(dtx)
                 End If
-            Case 7, 8, 9
+            Case InMoneyNm, OutMoneyNm, BlncNm
                 If flag = ToGrid Then
-                    If nm = 9 Then
+                    If nm = BlncNm Then
                         PP = CnvMoney(dtx, ToMoney0)
                     Else
                         PP = CnvMoney(dtx, ToMoney)
@@ -1681,7 +1662,7 @@ K222:
                 Else
                     PP = CnvMoney(dtx, FromMoney)
                 End If
-            Case 4, 5, 6
+            Case ItemNm, BrkDnNm, ShopNm
                 PP = RTrim(dtx)
         End Select
         CnvInData = PP
@@ -1695,26 +1676,26 @@ K222:
     Public Sub SetBlnc(ByVal Grid As DataGrid, ByVal row As Short)
         Dim MW, Blnc As Integer
         Dim NowRow As Short
-        Dim AccIn As Integer
-        Dim AccOut As Integer
-        Dim AccBlnc As Short
+        Dim InCol As Integer
+        Dim OutCol As Integer
+        Dim BlncCol As Short
 
         With Grid
-            AccIn = Grid205.DG_GetColNm(7)
-            AccOut = Grid205.DG_GetColNm(8)
+            InCol = Grid205.DG_GetColNm(InMoneyNm)
+            OutCol = Grid205.DG_GetColNm(OutMoneyNm)
 
-            AccBlnc = Grid205.DG_GetColNm(BlncNm)
-            Blnc = CInt(Val(CnvInData(BlncNm, .Items.Item(row - 1).Item(AccBlnc), ToEdit)))
+            BlncCol = Grid205.DG_GetColNm(BlncNm)
+            Blnc = CInt(Val(CnvInData(BlncNm, .Items.Item(row - 1).Item(BlncCol), ToEdit)))
             NowRow = Grid205.DG_GetDataY(row)
             Do Until NowRow > NowDtQ
-                MW = CInt(Val(CnvInData(InMoneyNm, .Items.Item(row).Item(AccIn), ToEdit)))
+                MW = CInt(Val(CnvInData(InMoneyNm, .Items.Item(row).Item(InCol), ToEdit)))
                 If MW > 0 Then
                     Blnc += MW
                 Else
-                    MW = CInt(Val(CnvInData(OutMoneyNm, .Items.Item(row).Item(AccOut), ToEdit)))
+                    MW = CInt(Val(CnvInData(OutMoneyNm, .Items.Item(row).Item(OutCol), ToEdit)))
                     Blnc -= MW
                 End If
-                .Items.Item(row).Item(AccBlnc) = CnvMoney(Format(Blnc), ToMoney0)
+                .Items.Item(row).Item(BlncCol) = CnvMoney(Format(Blnc), ToMoney0)
                 NowRow += 1
                 row += 1
             Loop
@@ -1729,24 +1710,24 @@ K222:
         Dim wRow As Short
         Dim BaseRow As Short
         Dim amt As Integer
-        Dim AccIn As Integer
-        Dim AccOut As Integer
-        Dim AccBlnc As Short
+        Dim InCol As Integer
+        Dim OutCol As Integer
+        Dim BlncCol As Short
         With Grid
             wRow = 1
             BaseRow = Grid205.DG_GetRowNm(wRow)
-            AccBlnc = Grid205.DG_GetColNm(BlncNm)
-            AccIn = Grid205.DG_GetColNm(7)
-            AccOut = Grid205.DG_GetColNm(8)
+            BlncCol = Grid205.DG_GetColNm(BlncNm)
+            InCol = Grid205.DG_GetColNm(InMoneyNm)
+            OutCol = Grid205.DG_GetColNm(OutMoneyNm)
             Do Until wRow > NowDtQ
-                amt = CInt(Val(CnvInData(InMoneyNm, .Items.Item(BaseRow).Item(AccIn), ToEdit)))
+                amt = CInt(Val(CnvInData(InMoneyNm, .Items.Item(BaseRow).Item(InCol), ToEdit)))
                 If amt > 0 Then
                     Blnc = Blnc + amt
                 Else
-                    amt = CInt(Val(CnvInData(OutMoneyNm, .Items.Item(BaseRow).Item(AccOut), ToEdit)))
+                    amt = CInt(Val(CnvInData(OutMoneyNm, .Items.Item(BaseRow).Item(OutCol), ToEdit)))
                     Blnc = Blnc - amt
                 End If
-                .Items.Item(BaseRow).Item(AccBlnc) = CnvMoney(Format(Blnc), ToMoney0)
+                .Items.Item(BaseRow).Item(BlncCol) = CnvMoney(Format(Blnc), ToMoney0)
                 wRow += 1
                 BaseRow += 1
             Loop
@@ -1758,9 +1739,9 @@ K222:
     ''' pass picks the next larger date and copies every row with that date, in the order they were
     ''' found.
     ''' </summary>
-    Public Sub InDtSort2(ByRef c As DataGrid, ByRef dtQ As Short)
-        Dim b1 As Integer
-        Dim AA As Integer
+    Public Sub InDtSort2(ByRef Grid As DataGrid, ByRef dtQ As Short)
+        Dim NxtDate As Integer
+        Dim CpyDate As Integer
         Dim JJ, KK, LL As Short
         Dim DD As Integer
         Dim MsgS, MsgNm As String
@@ -1788,47 +1769,47 @@ K222:
         Blnc0 = ELVARA(0).Blnc - ELVARA(0).InMoney + ELVARA(0).OutMoney
         ReDim HHW(dtQ - 1)
         ' Starting value that is larger than any yyyymmdd date with a year below 3000.
-        b1 = 30000000
+        NxtDate = 30000000
         '一番若いDATAを探す
         For JJ = 1 To dtQ
             With ELVARA(JJ - 1)
                 DD = .year * 10000 + .Month * 100 + .day
             End With
-            If DD < b1 Then
-                b1 = DD
+            If DD < NxtDate Then
+                NxtDate = DD
                 NowRec = JJ                     '開始データが読み込まれているレコード番号
             End If
         Next JJ
         KK = 1
         Do
-            AA = b1
-            b1 = 300000000
+            CpyDate = NxtDate
+            NxtDate = 300000000
             For JJ = 1 To dtQ
                 With ELVARA(JJ - 1)
                     DD = .year * 10000 + .Month * 100 + .day
                     ' NowRec is the first row that holds the date now being copied, so earlier
                     ' rows can be skipped.
                     If JJ >= NowRec Then
-                        If DD = AA Then
+                        If DD = CpyDate Then
                             HHW(KK - 1) = ELVARA(JJ - 1)
                             KK += 1
                             If KK > dtQ Then Exit For
                         End If
                     End If
-                    If DD > AA Then
-                        If DD < b1 Then
-                            b1 = DD
+                    If DD > CpyDate Then
+                        If DD < NxtDate Then
+                            NxtDate = DD
                             NowRec = JJ
                         End If
                     End If
                 End With
             Next JJ
         Loop While KK <= dtQ
-        With c
+        With Grid
             Call SetGridData(dtQ, HHW, False)
             ' Balances are recounted from the balance before data row 1, so whichever row the sort
             ' brings to the top shows that balance plus its own amount.
-            Call SetFirstBlnc(c, Blnc0)
+            Call SetFirstBlnc(Grid, Blnc0)
         End With
 
         frmMsg.MsgOff()
@@ -1937,11 +1918,11 @@ K222:
                 Next col2
             Next LL
             lineNm = Grid205.DG_GetRowNm(nm)  '挿入行を空白にする
-            For col2 = 4 To 8
+            For col2 = ItemNm To OutMoneyNm
                 .Items.Item(lineNm).Item(Grid205.DG_GetColNm(col2)) = ""
             Next col2
             For col2 = 1 To 2
-                .Items.Item(lineNm).Item(Grid205.DG_GetColNm(9 + col2)) = ""
+                .Items.Item(lineNm).Item(Grid205.DG_GetColNm(BlncNm + col2)) = ""
             Next col2
         End With
         dtQ += 1
@@ -1960,7 +1941,7 @@ K222:
         With Grid
             BaseCol = Grid205.DG_GetColNm(1)            '日付年カラム
             ' 1行目を削除する時は、その行の前の残高から残高を計算し直す
-            If nm = 1 Then Blnc0 = Val(CnvInData(BlncNm, .Items(0).Item(BaseCol + 8), ToEdit)) - Val(CnvInData(InMoneyNm, .Items(0).Item(BaseCol + 6), ToEdit)) + Val(CnvInData(OutMoneyNm, .Items(0).Item(BaseCol + 7), ToEdit))
+            If nm = 1 Then Blnc0 = Val(CnvInData(BlncNm, .Items(0).Item(Grid205.DG_GetColNm(BlncNm)), ToEdit)) - Val(CnvInData(InMoneyNm, .Items(0).Item(Grid205.DG_GetColNm(InMoneyNm)), ToEdit)) + Val(CnvInData(OutMoneyNm, .Items(0).Item(Grid205.DG_GetColNm(OutMoneyNm)), ToEdit))
             end1 = dtQ - 1
             If Math.Abs(DataPosF) = 2 Then
                 end1 = end1 + 1
@@ -1999,7 +1980,6 @@ K222:
     Public Function ElvaraNowSave(ByVal flag As Short) As Short
         Dim SS As String
         Dim JJ As Short
-        Dim Sec As Single
 
         If InDtChngF Then
             Call GetAllInData(NowDtQ, ELVARA)
@@ -2025,8 +2005,7 @@ K222:
         ' Only a call with a non-zero flag shows the result for 1.2 seconds.
         If flag <> 0 And ElvaraNowSave = 0 Then
             frmMsg.MsgOn(SS, "強制保存")
-            Sec = 1.2
-            WaitSub(Sec)
+            WaitSub(1.2F)
             frmMsg.MsgOff()
             System.Windows.Forms.Application.DoEvents()
 
