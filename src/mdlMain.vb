@@ -232,8 +232,8 @@ Partial Module mdlMain
   Public Const MaxMoney As Integer = 999999999          '最大金額 標準 枠内の最大値
   Public FstNowMonthQ As Short                          '初期設定値上書き時の今月数
   ''' <summary>
-  ''' ITset limits IT.FstMonthQ to the same 2 to 12 range using literal values, so keep the two in
-  ''' step.
+  ''' ITset clamps IT.FstMonthQ to the range MinFstNowMonthQ to MaxFstNowMonthQ when it sets
+  ''' FstNowMonthQ.
   ''' </summary>
   Public Const MaxFstNowMonthQ As Short = 12            '初期設定今月数の最大値
   Public Const MinFstNowMonthQ As Short = 2             '初期設定今月数の最小値
@@ -496,7 +496,7 @@ Partial Module mdlMain
     '-----< Splashウィンドウ表示 >-------------------------------------'07/06/2011
     With frmSplash
       ' 2018/01/09
-      .SplashOn(MainIcon, MainTitleImage, ProgramName, "Elvara205f" & " (" & Version & ")", Provider, 0, "", 0)
+      .SplashOn(MainIcon, MainTitleImage, ProgramName, ProgramFile & " (" & Version & ")", Provider, 0, "", 0)
     End With
 
     '-------------------------------------------------------------------------------------------------------------------------------
@@ -679,12 +679,12 @@ FilePrcsErr:                                          'エラーの時ジャン�
       If RetVal < 0 Then Return -1
     Loop Until RetVal <> 1
 
-    Dim di1 As Integer
-    For di1 = 0 To 1
+    Dim io As Integer
+    For io = 0 To 1
       ' The combo and the list of each direction get the same names in rank order, with NoDtIn
       ' first.
-      TableSetItem(f.cboITEM(di1), ItemRegQ(di1), ItemId, ItemDt, di1, 1) '項目名
-      TableSetItem(f.lstITEM(di1), ItemRegQ(di1), ItemId, ItemDt, di1, 1) '項目名
+      TableSetItem(f.cboITEM(io), ItemRegQ(io), ItemId, ItemDt, io, 1) '項目名
+      TableSetItem(f.lstITEM(io), ItemRegQ(io), ItemId, ItemDt, io, 1) '項目名
     Next
 
     ' The link item names must exist in the item table. If registering them fails, linking is
@@ -742,8 +742,8 @@ FilePrcsErr:                                          'エラーの時ジャン�
         Return 1
       End If
 
-      ' The pattern makes the backup or restore cover every .usr file of the account folder.
-      RetVal = FileBackUpPrcs("*.usr", "入出金データ", RetVal) 'バックアップファイル対応 2/8/97
+      ' The pattern makes the backup or restore cover every IoPrim file of the account folder.
+      RetVal = FileBackUpPrcs("*" & IoPrim, "入出金データ", RetVal) 'バックアップファイル対応 2/8/97
       If RetVal < 0 Then Return -1
     Loop Until RetVal <> 1
     '------------------------------------------------< 口座別連動テーブル(Group)記録 >-------------------------------------------------------------
@@ -841,35 +841,34 @@ OpenFileErr:                        'error
     ' TbBankInitPath. Returns 0 on success, or -1 after showing its own message.
     Dim hFaccDir As String                        ' 2016/09/16
     Dim RetVal As Short
-    Dim TbInitPath As String        'テーブルデータ用初期ファイルパス
+    Dim InitPath As String          'テーブルデータ用初期ファイルパス
 
     If AccNm = 0 Then                             '現金の時
-      ' The local TbInitPath hides the module field, so the field is named through mdlMain.
-      TbInitPath = mdlMain.TbInitPath             '現金用初期設定データの場所指定
+      InitPath = mdlMain.TbInitPath               '現金用初期設定データの場所指定
     Else                                          '口座の時
-      TbInitPath = TbBankInitPath                 '口座用初期設定データの場所指定
+      InitPath = TbBankInitPath                   '口座用初期設定データの場所指定
     End If
 
     '------------------------------------------------------------------------------------------------
     '                               必要なデータファイルがない時
     '------------------------------------------------------------------------------------------------
-    If Dir(TbInitPath, FileAttribute.Directory) = "" Then
+    If Dir(InitPath, FileAttribute.Directory) = "" Then
       RetVal = -1       'データ初期ファイルの設置がない時、処理不能 05/18/2011
     Else
       '------------< 初期設定用 Primaryﾌｧｲﾙをセット 11/18/2011 >------
-      If CopySub("*.*", TbInitPath, DataAccPath, 1, "") Then
+      If CopySub("*.*", InitPath, DataAccPath, 1, "") Then
         RetVal = -1
       Else
         '-----------------------------------------------< Rename テーブル初期設定用テーブル >-----------07/27/2012 
         If AccNm <> 0 Then                                '口座の時
-          ' Dir("*.tbv") and Rename take names relative to the current directory, so it is
+          ' Dir and Rename take names relative to the current directory, so it is
           ' switched to the account folder and switched back afterwards.
           ChDir(DataAccPath)
-          hFaccDir = RTrim(Dir("*.tbv"))                  '旧名称を新名称にファイル名の変更処理 09/14/2010 作成
+          hFaccDir = RTrim(Dir("*" & TbBankPrim))         '旧名称を新名称にファイル名の変更処理 09/14/2010 作成
           Do While hFaccDir <> ""
-            ' Drops the 4 characters of ".tbv" and adds RgPrim, so "TBITEM.tbv" becomes
+            ' Drops the TbBankPrim suffix and adds RgPrim, so "TBITEM.tbv" becomes
             ' "TBITEM.hhv".
-            Rename(hFaccDir, VB.Left(hFaccDir, Len(hFaccDir) - 4) & RgPrim)
+            Rename(hFaccDir, VB.Left(hFaccDir, Len(hFaccDir) - Len(TbBankPrim)) & RgPrim)
             hFaccDir = Dir()
           Loop
           ChDir(My.Application.Info.DirectoryPath)
@@ -888,7 +887,7 @@ OpenFileErr:                        'error
   '----------------------------------------------------------------------------
   Private Function FileBackUpPrcs(ByVal DataFile As String, ByVal DataName As String, ByVal flag As Short) As Short
     Dim argfile As String = ""    ' 2016/11/26 ファイル名
-    Dim args As String = ""       ' 2016/11/26
+    Dim argpath As String = ""    ' 2016/11/26
     Dim msg As String                                     ' 2016/09/16
     Dim RetVal As Short
     Dim FlagRet As Short
@@ -901,7 +900,7 @@ OpenFileErr:                        'error
     db2path = BkUpAccPath
 
     '----------------------------------< パスとファイル名の分離 >-------------------- 06/01/2013
-    GetPathFile(DataFile, args, argfile)
+    GetPathFile(DataFile, argpath, argfile)
 
     If flag = 0 Then                                        'ファイルの作成が正常に終了している時
       '----------------------------------------------------------------------------------------------------------------------
@@ -1111,9 +1110,9 @@ NoSetting:
 
     box.Items.Clear()                                     'データ初期化
 
-    ' Numbers 101-200 are expense items; for example, 103 is expense item 3.
-    If ItemNm > 100 Then                                  '出金ボックス
-      InOutF = 1 : ItemNof = ItemNm - 100
+    ' Numbers above ItemInDtQ are expense items; for example, 103 is expense item 3.
+    If ItemNm > ItemInDtQ Then                            '出金ボックス
+      InOutF = 1 : ItemNof = ItemNm - ItemInDtQ
     Else
       InOutF = 0 : ItemNof = ItemNm
     End If
@@ -1204,22 +1203,22 @@ NoSetting:
   '----------------------------------------------------------------------------
   '               印刷初期設定データの変更チェック
   '----------------------------------------------------------------------------
-  Private Sub CheckPrInitData(ByVal d1 As String, ByVal d2 As String, ByVal d3 As Short, _
-                              ByVal d4 As Short, ByVal d5 As Short, flag As Short)
+  Private Sub CheckPrInitData(ByVal PrTitle As String, ByVal PrUsrName As String, ByVal PPsize As Short, _
+                              ByVal PrBaseX As Short, ByVal PrBaseY As Short, flag As Short)
     ' A static snapshot shared by every caller. Flag 0 stores the values, and flag 1 compares
     ' against them and writes the settings file on any difference. Each 0 call must come before
     ' its 1 call, and another 0 call in between replaces the snapshot.
-    Static s1 As String, s2 As String, s3 As Short, s4 As Short, s5 As Short
+    Static OldPrTitle As String, OldPrUsrName As String, OldPPsize As Short, OldPrBaseX As Short, OldPrBaseY As Short
     Dim RetVal As Short
     '----------------------------------------------------------------------------------------11/16/2011 start
     If flag = 0 Then                                        '印刷データ登録前の値を記録
-      s1 = d1
-      s2 = d2
-      s3 = d3
-      s4 = d4
-      s5 = d5
+      OldPrTitle = PrTitle
+      OldPrUsrName = PrUsrName
+      OldPPsize = PPsize
+      OldPrBaseX = PrBaseX
+      OldPrBaseY = PrBaseY
     Else
-      If s1 <> d1 Or s2 <> d2 Or s3 <> d3 Or s4 <> d4 Or s5 <> d5 Then
+      If OldPrTitle <> PrTitle Or OldPrUsrName <> PrUsrName Or OldPPsize <> PPsize Or OldPrBaseX <> PrBaseX Or OldPrBaseY <> PrBaseY Then
         RetVal = InitWrite(InitFile, IT)                   '変更時ファイル書込み 09/18/2010
       End If
     End If
@@ -1248,8 +1247,7 @@ NoSetting:
     End If
     If tms2 = "" Then tms2 = PsnName
 
-    ' 55 and 52 are the values of MaxPrLineQA4 and MaxPrLineQB5.
-    Elvara_Ttl.TotalPrint(tms1, tms2, IT.TotalPPsize, IT.PrTotalBaseX, IT.PrTotalBaseY, 55, 52)
+    Elvara_Ttl.TotalPrint(tms1, tms2, IT.TotalPPsize, IT.PrTotalBaseX, IT.PrTotalBaseY, MaxPrLineQA4, MaxPrLineQB5)
 
     ' Once used, the "(集計)" fallback is stored as the title, so later prints treat it as a set
     ' title.
@@ -1401,7 +1399,7 @@ NoSetting:
     ' Shows the print dialog with the two dates, the title, the user name and the margins. An
     ' empty dIn1 leaves out the date fields and the date check. Returns nonzero when cancelled, or
     ' 0 with the ByRef values updated.
-    Dim i1 As Short, s1 As Short
+    Dim DinQ As Short, FsetNm As Short
     Dim fmtin As String = ""
     Dim ttl1(5) As String, ttl2(3) As String
     Dim pos1 As Short
@@ -1419,9 +1417,9 @@ NoSetting:
     ttl2(1) = "ユーザ名："
 
     If dIn1 = "" Then                               ' データがない時 15/12/2011
-      i1 = 0
+      DinQ = 0
     Else
-      i1 = 6
+      DinQ = 6
       ' A 10-character date has a 4-digit year and any other length a 2-digit one; "yyyy/MM/dd"
       ' splits into year, month and day parts.
       If Len(dIn1) = 10 Then pos1 = 4 Else pos1 = 2
@@ -1448,15 +1446,15 @@ NoSetting:
     ' on return PPsize is only ever 13 or 9.
     If PPsize = 13 Then flg = 1 Else flg = 0      ' 11/02/2016
 
-    ' s1 becomes 1 or 2 when the start or the end date fails CheckDate, and is passed back to the
-    ' dialog on the next round.
-    s1 = 0
+    ' FsetNm becomes 1 or 2 when the start or the end date fails CheckDate, and is passed back to
+    ' the dialog on the next round.
+    FsetNm = 0
     Do
-      Ret = frmPr.PrSetDataIn(i1, ttl1, BuffData, 4, ttl2, SetData, flg, msg, ttl, 0, 0, 3, s1)
+      Ret = frmPr.PrSetDataIn(DinQ, ttl1, BuffData, 4, ttl2, SetData, flg, msg, ttl, 0, 0, 3, FsetNm)
 
       If Ret Then Return Ret                          'キャンセルの時
       '---< チェックなし印刷データなし 15/12/2011
-      If i1 = 0 Then Exit Do                          'データがない時
+      If DinQ = 0 Then Exit Do                        'データがない時
 
       ' Val followed by Format pads the parts again, so "3" becomes "03".
       dOut1 = Format(Val(BuffData(0)), New String("0"c, pos1)) & fmtin & Format(Val(BuffData(1)), "00") & _
@@ -1465,9 +1463,9 @@ NoSetting:
               fmtin & Format(Val(BuffData(5)), "00")
 
       If CheckDate(dOut1) <> 0 Then
-        s1 = 1
+        FsetNm = 1
       ElseIf CheckDate(dOut2) <> 0 Then
-        s1 = 2
+        FsetNm = 2
       Else
         Exit Do
       End If
@@ -1707,7 +1705,7 @@ NoSetting:
     Dim tbcal As String
     Dim cnt As Short
     Dim Rnk As Short
-    Dim flg As Short                              ' 2016/11/26
+    Dim MaxQ As Short                             ' 2016/11/26
 
     CheckItemNameAcc = 1
     For cnt = 1 To dtQ
@@ -1721,12 +1719,12 @@ NoSetting:
 
     If CheckItemNameAcc = 1 Then                      '登録されていない時登録数チェック
       If io = 0 Then                                  '入金の時
-        flg = ItemInDtQ
+        MaxQ = ItemInDtQ
       Else
-        flg = ItemOutDtQ
+        MaxQ = ItemOutDtQ
       End If
 
-      If dtQ >= flg Then CheckItemNameAcc = -1          'エラーの時
+      If dtQ >= MaxQ Then CheckItemNameAcc = -1         'エラーの時
     End If
   End Function
 
@@ -1918,14 +1916,14 @@ NoSetting:
   Public Function TableWrite() As Short
     ' Writes each table whose TableChangeF flag is set, and clears the flag even when the write
     ' fails. Returns -1 and shows one message if any write failed.
-    Dim flag As Short, io As Short
+    Dim flag As Short, tbcode As Short
     Dim Msg As String, Msg2 As String                    ' 2016/09/16
 
     flag = 0
-    io = 0
+    tbcode = 0
     Do
-      If TableChangeF(io) Then
-        Select Case io
+      If TableChangeF(tbcode) Then
+        Select Case tbcode
           Case 0                                          '項目名
             If MxItemWrite(TbItemFile, ItemRegQ, ItemId, ItemDt) Then flag = -1       '書込み処理⇒サブにデータエラー対応含む
           Case 1                                          '内訳名
@@ -1934,10 +1932,10 @@ NoSetting:
             If ShopAllWrite(TbShopFile, ShopDt) Then flag = -1     'Path指定による書込み方式に変更 21/09/2011
         End Select
 
-        TableChangeF(io) = 0
+        TableChangeF(tbcode) = 0
       End If
-      io = io + 1
-    Loop Until io > 2
+      tbcode = tbcode + 1
+    Loop Until tbcode > 2
 
     If flag Then
       Msg = "テーブルデータのファイル書き込みに失敗しました"
@@ -1957,7 +1955,7 @@ NoSetting:
     ' 1 changes nothing and sets no flag. With flag 0, nm is the direction; otherwise it is the
     ' combined item number.
     Dim i As Short, uhBrKnm As Short
-    Dim tmp As Short, sameF As Short
+    Dim tblq As Short, sameF As Short
     Dim FrmMainWk As MainWindow                           '２重代入エラー対策
     Dim argobj As Object
 
@@ -1966,8 +1964,8 @@ NoSetting:
     dt = RTrim(dt)
 
     If flag = 0 Then                                      '項目名の時
-      tmp = ItemRegQ(nm)
-      For i = 1 To tmp
+      tblq = ItemRegQ(nm)
+      For i = 1 To tblq
         If RTrim(ItemDt(nm, ItemId(nm, i - 1) - 1)) = dt Then    ' 2016/09/16 登録項目名と一致する時
           sameF = i
           Exit For
@@ -1987,17 +1985,17 @@ NoSetting:
         Next
         ItemId(nm, 0) = uhBrKnm
 
-        TableSetItemCB(frmMain.cboITEM(nm), tmp, ItemId, ItemDt, nm, 1)
+        TableSetItemCB(frmMain.cboITEM(nm), tblq, ItemId, ItemDt, nm, 1)
 
         ' The list is rebuilt only while it is shown (IT.ItemWdspF > 0).
-        If IT.ItemWdspF > 0 Then TableSetItemLB(frmMain.lstITEM(nm), tmp, ItemId, ItemDt, nm, 1)
+        If IT.ItemWdspF > 0 Then TableSetItemLB(frmMain.lstITEM(nm), tblq, ItemId, ItemDt, nm, 1)
         TableChangeF(flag) = 1                          'テーブルデータ変更済フラグセット
         TblLearn = 0
         Return 0
       End If
     ElseIf flag = 1 Then                                  '内訳の時
-      tmp = BrkDnDt(nm - 1).RegQ                          'テーブル内の登録数
-      For i = 1 To tmp
+      tblq = BrkDnDt(nm - 1).RegQ                         'テーブル内の登録数
+      For i = 1 To tblq
         If (RTrim(BrkDnDt(nm - 1).nam(BrkDnDt(nm - 1).ID(i - 1) - 1))) = dt Then sameF = i : Exit For
       Next
 
@@ -2029,8 +2027,8 @@ NoSetting:
         Return 0
       End If
     Else                                                '店名の時
-      tmp = ShopDt(nm - 1).RegQ                         'テーブル内の登録数
-      For i = 1 To tmp
+      tblq = ShopDt(nm - 1).RegQ                        'テーブル内の登録数
+      For i = 1 To tblq
         If (RTrim(ShopDt(nm - 1).nam(ShopDt(nm - 1).ID(i - 1) - 1))) = dt Then sameF = i : Exit For
       Next
 
@@ -2115,22 +2113,21 @@ NoSetting:
   '           データ補助作業選択
   '----------------------------------------------------------------------------
   Public Function SelectUtility() As Short
-    ' The menu has 4 entries. 800 is the value of HelpID_Utility. Only positive results are kept
-    ' in LastSel.
+    ' The menu has 4 entries. Only positive results are kept in LastSel.
     Static LastSel As Short
-    Dim Sel12(3) As String
+    Dim Sel(3) As String
     Dim SelNum As Short                        '2005/01/25
 
     '*****************************************  Utility作業の設定
 
-    Sel12(0) = "各データの保管"
-    Sel12(1) = "保管データ復帰"
-    Sel12(2) = "開始日付の変更"
+    Sel(0) = "各データの保管"
+    Sel(1) = "保管データ復帰"
+    Sel(2) = "開始日付の変更"
     ' 2013/03
-    Sel12(3) = "家計簿ﾃﾞｰﾀのｲﾝﾎﾟｰﾄ"
+    Sel(3) = "家計簿ﾃﾞｰﾀのｲﾝﾎﾟｰﾄ"
 
     With frmSelect
-      SelNum = .SubMenuH("    「 補助 」の 作業選択", LastSel, 4, Sel12, 800)  '2005/01/25
+      SelNum = .SubMenuH("    「 補助 」の 作業選択", LastSel, 4, Sel, HelpID_Utility)  '2005/01/25
     End With
 
     If SelNum > 0 Then LastSel = SelNum
@@ -2150,8 +2147,7 @@ NoSetting:
     '-----< ver.4 Default Value 05/06/2011
     IT.MaxOnDataQ = 500                       '一度に読込むデータの件数
     IT.FstMonthQ = 3                          '起動時今月を先頭とした単月数
-    ' 12 and 2 are the values of MaxFstNowMonthQ and MinFstNowMonthQ.
-    FstNowMonthQ = BetweenMaxMin(IT.FstMonthQ, 12, 2) '初期月数の設定
+    FstNowMonthQ = BetweenMaxMin(IT.FstMonthQ, MaxFstNowMonthQ, MinFstNowMonthQ) '初期月数の設定
 
     IT.IoItWidthInitF = 0                     '入出金項目名幅の初期化処理
     IT.MxItWidthInitF = 0                     'テーブル項目名幅の初期化処理
@@ -2480,10 +2476,10 @@ NoSetting:
   '----------------------------------------------------------------------------
   Public Function GetItemRegNm(ByVal ItemIo As Short, ByVal ListNm As Short) As Short
     Dim ItemNumber As Short
-    ' ListNm is a 0-based rank. The result is ItemIo * 100 plus the 1-based slot; for example,
-    ' expense slot 7 gives 107, the numbering used by BrkDnDt, ShopDt and TableSetShop.
+    ' ListNm is a 0-based rank. The result is ItemIo * ItemInDtQ plus the 1-based slot; for
+    ' example, expense slot 7 gives 107, the numbering used by BrkDnDt, ShopDt and TableSetShop.
     ItemNumber = ItemId(ItemIo, ListNm)
-    Return ItemIo * 100 + ItemNumber
+    Return ItemIo * ItemInDtQ + ItemNumber
   End Function
 
   '----------------------------------------------------------------------------
@@ -2536,20 +2532,19 @@ NoSetting:
     Beep()                                            'ビープ必要
 
     Dim Hno As Short
-    ' These codes are the values of HelpID_SelMode through HelpID_Money.
     Select Case nm
       Case 0                                          'モード選択
-        Hno = 100
+        Hno = HelpID_SelMode
       Case 1, 2, 3                                    '日付選択
-        Hno = 101
+        Hno = HelpID_Date
       Case 4                                          '項目名選択
-        Hno = 102
+        Hno = HelpID_Item
       Case 5                                          '内訳名選択
-        Hno = 103
+        Hno = HelpID_BrkDn
       Case 6                                          '店名選択
-        Hno = 104
+        Hno = HelpID_Shop
       Case Else
-        Hno = 105
+        Hno = HelpID_Money
     End Select
 
   End Sub
