@@ -261,8 +261,8 @@ Partial Public Class MainWindow
                 ' The window stays hidden while sizes and the grid are rebuilt, and is shown
                 ' once data is loaded.
                 .Visibility = Visibility.Hidden
-                ' IT.Wstat holds a WindowState value, where 2 is Maximized.
-                If IT.Wstat = 2 Then
+                ' IT.Wstat holds a WindowState value.
+                If IT.Wstat = WindowState.Maximized Then
                     .WindowState = WindowState.Maximized
                 Else
                     .WindowState = WindowState.Normal
@@ -335,7 +335,7 @@ Partial Public Class MainWindow
         Dim FlNmEx As String = ""           ' 保管／復帰処理ガイダンス表示用
 
         ' *** 既存データの強制上書き保存 ***
-        If MenuSel = 1600 Then
+        If MenuSel = MfilEnd Then
             ' Ending shows its message before the save starts.
             frmMsg.MsgOn("終了処理中...", "終了")
         End If
@@ -356,17 +356,17 @@ Partial Public Class MainWindow
             With Me
                 .dGrid.IsEnabled = False
 
-                If .MenuSel = 1600 Then
+                If .MenuSel = MfilEnd Then
                     AllEndPrcs()
                 Else
                     Select Case .MenuSel
-                        Case 1200
+                        Case MfilSave
                             '***** 入出金データファイルを指定保管 *****
                             FrNm = 1    ' 保管
                             result = SelectCopyData(FrNm, Pos, FlNmEx)
                             If result = 0 Then result = AllFileCopy(FrNm, Pos, FlNmEx, PsnName)
 
-                        Case 1300
+                        Case MfilLoad
                             '***** 保管データの復帰 *****
                             FrNm = 2    ' 復帰
                             result = SelectCopyData(FrNm, Pos, FlNmEx)
@@ -380,7 +380,7 @@ Partial Public Class MainWindow
                                 End If
                             End If
 
-                        Case 1400
+                        Case MfilReStart
                             '*** 開始日付の変更処理 *****
                             result = InDtRestart(ElvaraInf)
                             ' Any non-zero result from changing the start date ends the
@@ -390,7 +390,7 @@ Partial Public Class MainWindow
                                 Exit Sub
                             End If
 
-                        Case 5100
+                        Case MhlpHelp
                             '*** 説明画面を表示する *****
                             FocusStat(0)
 
@@ -556,19 +556,20 @@ Partial Public Class MainWindow
             If .Visibility = Visibility.Hidden Or .WindowState = WindowState.Minimized Then
                 Exit Sub
             End If
-            ' Only a Normal window is held between 300 and MaxFormWidth/MaxFormHeight.
+            ' Only a Normal window is held between MinFormWidth/MinFormHeight and
+            ' MaxFormWidth/MaxFormHeight.
             If .WindowState = WindowState.Normal Then
                 If .Width > MaxFormWidth Then
                     .Width = MaxFormWidth
                 End If
-                If .Width < 300 Then
-                    .Width = 300
+                If .Width < MinFormWidth Then
+                    .Width = MinFormWidth
                 End If
                 If .Height > MaxFormHeight Then
                     .Height = MaxFormHeight
                 End If
-                If .Height < 300 Then
-                    .Height = 300
+                If .Height < MinFormHeight Then
+                    .Height = MinFormHeight
                 End If
             End If
 
@@ -694,13 +695,13 @@ Partial Public Class MainWindow
     ''' メニューボタンのサイズを設定する。
     ''' </summary>
     Private Sub MenuBtnSet(ByVal BtnInt As Integer)
-        Dim menuBtnX As Int16 = CShort(btnWd * 1)
+        Dim menuBtnWd As Int16 = CShort(btnWd)
         Dim Index As Int16
 
         BtnInt = 3 - 1
         For Index = 0 To 2
             With cmdMenu(Index)
-                .Width = menuBtnX
+                .Width = menuBtnWd
                 .Height = btnHt
             End With
         Next
@@ -788,10 +789,10 @@ Partial Public Class MainWindow
         Dim Finish As Int16
 
         ' Codes go in steps of 100: tag 0 gives 1100 and tag 5 gives 1600.
-        MenuNo = CType(1000, Short) + (sender.tag + 1) * 100
+        MenuNo = Menu1 + (sender.tag + 1) * 100
 
         Select Case MenuNo
-            Case 1100
+            Case MfilSaveIo
                 ' 前のフォーカス位置を復帰させる
                 FocusStat(1)
                 ' 現在情報を記録
@@ -804,14 +805,14 @@ Partial Public Class MainWindow
                 FocusStat(2)
                 Exit Sub
 
-            Case 1200, 1300, 1400
+            Case MfilSave, MfilLoad, MfilReStart
                 ' The edit is committed first, and a failure cancels the choice.
                 Finish = InDataRegEnd(2)
                 If Finish <> 0 Then
                     Exit Sub
                 End If
 
-            Case 1600
+            Case MfilEnd
                 Finish = InDataRegEnd(2)
                 If Finish <> 0 Then
                     Exit Sub
@@ -829,37 +830,37 @@ Partial Public Class MainWindow
         Dim focusObj As Object = FocusManager.GetFocusedElement(Me)
 
         ' Codes go in steps of 10: tag 0 gives 2010 (cut) and tag 4 gives 2050 (sort).
-        MenuNo = CType(2000, Short) + (sender.tag + 1) * 10
+        MenuNo = Menu2 + (sender.tag + 1) * 10
 
         FocusStat(0)
 
         Select Case MenuNo
-            Case 2010   '　切り取り
+            Case MedCut      '　切り取り
                 BaseLib205.EditCut(focusObj, 0)
 
-            Case 2020   '  コピー
+            Case MedCopy     '  コピー
                 BaseLib205.EditCopy(focusObj, 0)
 
-            Case 2030   '  貼付け
+            Case MedPaste    '  貼付け
                 BaseLib205.EditPaste(focusObj, 0)
 
-            Case 2050   '　並び替え
+            Case MedSort     '　並び替え
                 FocusStat(1)
                 IoSort()
 
-            Case 2060   '  行削除
+            Case MedDelete   '  行削除
                 FocusStat(1)
                 IoDelete()
 
-            Case 2070   '  行挿入
+            Case MedInSert   '  行挿入
                 FocusStat(1)
                 IoInsert()
 
-            Case 2080   '  移動
+            Case MedMove     '  移動
                 FocusStat(1)
                 IoMove()
 
-            Case 2100   '   強制保存
+            Case MedSaveIo   '   強制保存
                 FocusStat(1)
                 Finish = InDataRegEnd(2)
                 If Finish = 0 Then Finish = ElvaraNowSave(1)
@@ -873,16 +874,14 @@ Partial Public Class MainWindow
     ''' データの保管 / 復帰
     ''' </summary>
     Private Sub SubMenu3Ary_Click(sender As Object, ByVal ea As System.EventArgs)
-        Dim MenuNo As Int16
         Dim Finish As Int16
 
         ' 編集中状態の強制終了
         Finish = InDataRegEnd(2)
         If Finish <> 0 Then Exit Sub
 
-        MenuNo = CType(3000, Short) + (sender.tag + 1) * 100
+        MenuSel = Menu3 + (sender.tag + 1) * 100
 
-        MenuSel = MenuNo
         WorkSelPrcs()
     End Sub
 
@@ -892,7 +891,7 @@ Partial Public Class MainWindow
         Finish = InDataRegEnd(2)
         If Finish <> 0 Then Exit Sub
 
-        MenuSel = CType(4000, Short) + (sender.tag + 1) * 100
+        MenuSel = Menu4 + (sender.tag + 1) * 100
 
         WorkSelPrcs()
     End Sub
@@ -901,11 +900,7 @@ Partial Public Class MainWindow
     ''' ヘルプ
     ''' </summary>
     Private Sub SubMenu5Ary_Click(sender As Object, ByVal ea As System.EventArgs)
-        Dim MenuNo As Int16
-
-        MenuNo = CType(5000, Short) + (sender.tag + 1) * 100
-
-        MenuSel = MenuNo
+        MenuSel = Menu5 + (sender.tag + 1) * 100
 
         WorkSelPrcs()
     End Sub
@@ -915,7 +910,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub FormInit(ByVal BtnFlag As Boolean, ByVal TlbFlag As Boolean)
         Dim newImage As System.Windows.Media.Imaging.BitmapImage = Nothing
-        Dim ImageStr As String = Nothing
+        Dim BtnCap As String = Nothing
         Dim Index As Int16
 
         ' *** Menuボタン/ Toolbarボタンのキャプション等の設定 ***
@@ -933,13 +928,13 @@ Partial Public Class MainWindow
                     ' Text captions are chosen only when IT.FkeySelF is 0.
                     If IT.FkeySelF = 0 Then
                         Select Case Index
-                            Case 0 : ImageStr = "説明"
-                            Case 1 : ImageStr = "ﾌｧｲﾙ"
-                            Case 2 : ImageStr = "終了"
+                            Case 0 : BtnCap = "説明"
+                            Case 1 : BtnCap = "ﾌｧｲﾙ"
+                            Case 2 : BtnCap = "終了"
                         End Select
                     End If
                 End With
-                BaseLib205.SetWtopButton(cmdMenu(Index), newImage, ImageStr, IT.FkeySelF, 0, 1)
+                BaseLib205.SetWtopButton(cmdMenu(Index), newImage, BtnCap, IT.FkeySelF, 0, 1)
 
                 '  tooltip表示
                 Select Case Index
@@ -965,12 +960,12 @@ Partial Public Class MainWindow
                     .Tag = Index
                     If IT.FkeySelF = 0 Then
                         Select Case Index
-                            Case 0 : ImageStr = "入力中止"
-                            Case 1 : ImageStr = "ﾃﾞｰﾀ編集"
+                            Case 0 : BtnCap = "入力中止"
+                            Case 1 : BtnCap = "ﾃﾞｰﾀ編集"
                         End Select
                     End If
                 End With
-                BaseLib205.SetWtopButton(cmdTool(Index), newImage, ImageStr, IT.FkeySelF, 0, 1)
+                BaseLib205.SetWtopButton(cmdTool(Index), newImage, BtnCap, IT.FkeySelF, 0, 1)
 
                 Select Case Index
                     Case 0 : SetToolTip(cmdTool(Index), "入力中の作業をキャンセルします")
@@ -986,11 +981,11 @@ Partial Public Class MainWindow
             picTool.Visibility = Visibility.Hidden
         End If
 
-        ImageStr = "拡大"
-        BaseLib205.SetWtopButton(cmdZoomIn, newImage, ImageStr, IT.FkeySelF, 1, 1)
+        BtnCap = "拡大"
+        BaseLib205.SetWtopButton(cmdZoomIn, newImage, BtnCap, IT.FkeySelF, 1, 1)
         SetToolTip(cmdZoomIn, "表示内容を拡大します")
-        ImageStr = "縮小"
-        BaseLib205.SetWtopButton(cmdZoomOut, newImage, ImageStr, IT.FkeySelF, 1, 1)
+        BtnCap = "縮小"
+        BaseLib205.SetWtopButton(cmdZoomOut, newImage, BtnCap, IT.FkeySelF, 1, 1)
         SetToolTip(cmdZoomOut, "表示内容を縮小します")
 
         ' The XAML lists are put in arrays so handlers can pick one by Tag 0 or 1.
@@ -1088,15 +1083,15 @@ Partial Public Class MainWindow
     ''' Control宣言に対する色関連
     ''' </summary>
     Private Sub SetCtrlColor()
-        Dim i As Integer
+        Dim frmBack As Integer
         Dim btnBack As Integer
 
         If Color205.InitializedFlag = False Then Color205 = BaseLib205.Color205Default
         With Me
             If Color205.InitializedFlag = False Then Color205.Initialize()
-            i = Color205.LightBack
+            frmBack = Color205.LightBack
             If BaseLib205.BtnBackColorFlag = 1 Then
-                btnBack = i
+                btnBack = frmBack
             Else
                 btnBack = Color205.ButtonBack
             End If
@@ -1108,7 +1103,7 @@ Partial Public Class MainWindow
                 BaseLib205.BtnBorderColOfst = &H222222      ' 標準の境界部色
             End If
 
-            BaseLib205.SetColorFromOle(Me, 0, i)
+            BaseLib205.SetColorFromOle(Me, 0, frmBack)
             Dim SetBtnCol As New Style
             SetBtnCol = BaseLib205.ButtonStyle
             BaseLib205.SetColorFromOle(lstITEM(0), 0, ColTbList)
@@ -1157,7 +1152,7 @@ Partial Public Class MainWindow
             DiaryBtnSet(2)
             SetCtrlColor()              ' 表示色セット
         End If
-        BaseLib205.GetStringSize(Me, "A", Me.FontFamily, CInt(Me.FontSize), fontWidth, fontHeight, fStyle)
+        BaseLib205.GetStringSize(Me, "A", Me.FontFamily, CInt(Me.FontSize), fontHeight, fontWidth, fStyle)
 
         '*****   ウインドウ サイズ *****
         With Me
@@ -1173,12 +1168,13 @@ Partial Public Class MainWindow
 
             If .WindowState = WindowState.Normal Then
                 'サイズのチェック
-                If IT.FormWidth(0) > MaxFormWidth Or IT.FormWidth(0) < 300 Then
-                    ' A stored size outside 300 to the maximum is replaced by 715 × 480.
-                    IT.FormWidth(0) = 715
+                If IT.FormWidth(0) > MaxFormWidth Or IT.FormWidth(0) < MinFormWidth Then
+                    ' A stored size outside MinFormWidth/MinFormHeight to the maximum is replaced
+                    ' by DftFormWidth × DftFormHeight.
+                    IT.FormWidth(0) = DftFormWidth
                 End If
-                If IT.FormHeight(0) > MaxFormHeight Or IT.FormHeight(0) < 300 Then
-                    IT.FormHeight(0) = 480
+                If IT.FormHeight(0) > MaxFormHeight Or IT.FormHeight(0) < MinFormHeight Then
+                    IT.FormHeight(0) = DftFormHeight
                 End If
 
                 .Width = IT.FormWidth(0)
@@ -1315,19 +1311,19 @@ Partial Public Class MainWindow
 
     Private Function AccLinkCheck(ByVal row As Int16) As Int16
         ' Val gives 0 for an empty cell, which means no link.
-        AccLinkCheck = Val(dGrid.Items(row).item(Grid205.DG_GetColNm(11)))
+        AccLinkCheck = Val(dGrid.Items(row).item(Grid205.DG_GetColNm(AccLinkNm)))
     End Function
 
     Public Sub AccLinkClear(ByVal nm As Int16)
-        dGrid.Items(Grid205.DG_GetRowNm(nm)).item(Grid205.DG_GetColNm(11)) = "0"
+        dGrid.Items(Grid205.DG_GetRowNm(nm)).item(Grid205.DG_GetColNm(AccLinkNm)) = "0"
     End Sub
 
     Private Sub AccLinkSet(ByVal row As Int16, ByVal flag As Int16)
         ' //  0=行削除待機、１＝行変更待機
         AccLink.TempQ += 1
-        ' TempQ counts entries and is stored in column 11 as the 1-based link. The first entry
-        ' writes "1" and uses array index 0.
-        dGrid.Items(row).item(Grid205.DG_GetColNm(11)) = Format(AccLink.TempQ, "")
+        ' TempQ counts entries and is stored in the AccLinkNm column as the 1-based link. The
+        ' first entry writes "1" and uses array index 0.
+        dGrid.Items(row).item(Grid205.DG_GetColNm(AccLinkNm)) = Format(AccLink.TempQ, "")
         ' The three arrays grow together, so each stays TempQ long.
         ReDim Preserve AccLink.TempFlag(AccLink.TempQ - 1)
         ReDim Preserve AccLink.TempDataOld(AccLink.TempQ - 1)
@@ -1373,7 +1369,7 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub IoInsert()
         Dim Mrow As Integer      ' 現在行
-        Dim MnowF As Integer     ' 現在行のデータ番号
+        Dim MnowNm As Integer    ' 現在行のデータ番号
 
         ' No row is inserted once the count has reached IT.MaxOnDataQ.
         If NowDtQ >= IT.MaxOnDataQ Then
@@ -1385,18 +1381,18 @@ Partial Public Class MainWindow
         Mrow = GetNowRowIndex()
         ' Row 0 cannot take a row before it.
         If Mrow < 1 Then Exit Sub  ' 先頭の場合は挿入不可
-        MnowF = Grid205.DG_GetDataY(Mrow)
+        MnowNm = Grid205.DG_GetDataY(Mrow)
 
         ' DataPosF of ±2 means all data is loaded. A row past the data then goes to the input
         ' line instead.
-        If Math.Abs(DataPosF) = 2 And MnowF > NowDtQ Then
+        If Math.Abs(DataPosF) = 2 And MnowNm > NowDtQ Then
             ' データ終了後の行の場合は入力行へ
             RetNewLine(dGrid)
             Exit Sub
         End If
 
         ' *** 一行挿入する ***
-        InsGridLine(dGrid, CShort(MnowF), NowDtQ)
+        InsGridLine(dGrid, CShort(MnowNm), NowDtQ)
         InDtChngF = True
 
         ' *** 元の位置へ入力用カーソルを戻す ***
@@ -1410,14 +1406,14 @@ Partial Public Class MainWindow
     Private Sub IoDelete()
         Dim SelMode As Int16
         Dim SelUnit As Int16
-        Dim FstRow As Integer
+        Dim LstRow As Integer
         Dim FstCol As Integer
-        Dim FstYear As Int16
-        Dim FstMonth As Int16
-        Dim FstDay As Int16
+        Dim LstYear As Int16
+        Dim LstMonth As Int16
+        Dim LstDay As Int16
 
         Dim IoY As Integer
-        Dim MnowF As Integer
+        Dim MnowNm As Integer
         Dim Finish As Int16
         Dim AcsR As Int16
 
@@ -1426,9 +1422,9 @@ Partial Public Class MainWindow
 
             ' ※　現在行を選択
             IoY = GetNowRowIndex()
-            MnowF = Grid205.DG_GetDataY(IoY)
+            MnowNm = Grid205.DG_GetDataY(IoY)
             ' Rows past the last entry are deleted without asking.
-            If Math.Abs(DataPosF) = 2 And MnowF > NowDtQ Then
+            If Math.Abs(DataPosF) = 2 And MnowNm > NowDtQ Then
                 ' 登録データの範囲外の行
             Else
                 SelUnit = CShort(.SelectionUnit)
@@ -1451,13 +1447,13 @@ Partial Public Class MainWindow
             If AccLinkOnFlag = True Then
                 AcsR = AccLinkCheck(CShort(IoY))
                 If AcsR <> 0 Then
-                    ' Column 11 holds a 1-based index into the AccLink temp arrays. A pending
-                    ' change (flag 1) is withdrawn (-1) and the row unlinked. Any other state
-                    ' is marked 3, delete.
+                    ' The AccLinkNm column holds a 1-based index into the AccLink temp arrays. A
+                    ' pending change (flag 1) is withdrawn (-1) and the row unlinked. Any other
+                    ' state is marked 3, delete.
                     If AccLink.TempFlag(AcsR - 1) = 1 Then
                         ' 変更データを一旦取り消す処理
                         AccLink.TempFlag(AcsR - 1) = -1
-                        dGrid.Items(IoY).item(Grid205.DG_GetColNm(11)) = "0"
+                        dGrid.Items(IoY).item(Grid205.DG_GetColNm(AccLinkNm)) = "0"
                     Else
                         ' 項目削除処理
                         AccLink.TempFlag(AcsR - 1) = 3
@@ -1469,20 +1465,20 @@ Partial Public Class MainWindow
                 End If
             End If
 
-            DelGridLine(dGrid, MnowF, NowDtQ)
+            DelGridLine(dGrid, MnowNm, NowDtQ)
 
-            ' When MnowF is now beyond NowDtQ, the display end date is reset from row NowDtQ.
-            If MnowF > NowDtQ Then
+            ' When MnowNm is now beyond NowDtQ, the display end date is reset from row NowDtQ.
+            If MnowNm > NowDtQ Then
                 ' *** 表示データの最終日付をセットし直し ***
-                FstRow = Grid205.DG_GetRowNm(NowDtQ)
-                FstCol = Grid205.DG_GetColNm(1)
-                FstYear = Val(.Items(FstRow).item(FstCol))
-                FstMonth = Val(.Items(FstRow).item(FstCol + 1))
-                FstDay = Val(.Items(FstRow).item(FstCol + 2))
+                LstRow = Grid205.DG_GetRowNm(NowDtQ)
+                FstCol = Grid205.DG_GetColNm(YearNm)
+                LstYear = Val(.Items(LstRow).item(FstCol))
+                LstMonth = Val(.Items(LstRow).item(FstCol + 1))
+                LstDay = Val(.Items(LstRow).item(FstCol + 2))
                 ' The year cell plus 2000 gives the full year.
-                ElvaraInf.DspYear2 = CShort(FstYear + 2000)
-                ElvaraInf.DspMonth2 = FstMonth
-                ElvaraInf.DspDay2 = FstDay
+                ElvaraInf.DspYear2 = CShort(LstYear + 2000)
+                ElvaraInf.DspMonth2 = LstMonth
+                ElvaraInf.DspDay2 = LstDay
                 DspDateOn()
             End If
         End With
@@ -1592,35 +1588,35 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub LineMove(ByVal year As Int16, ByVal Month As Int16, ByVal day As Int16)
         Dim iRow As Integer
-        Dim fstdate As Integer          ' 年の列番号
+        Dim YearCol As Integer          ' 年の列番号
         Dim RowItem As Integer
 
         With dGrid
-            fstdate = Grid205.DG_GetColNm(1)
+            YearCol = Grid205.DG_GetColNm(YearNm)
             ' This is a linear search over the data rows, and an exact date stops it. When the
             ' data is sorted (PreSortF False), the first later date stops it one row earlier,
             ' at the last row before the target. Unsorted data stops only on an exact match.
             For iRow = 1 To NowDtQ
                 RowItem = Grid205.DG_GetRowNm(iRow)
                 ' Year cells hold an offset from 2000.
-                If Val(.Items(RowItem).item(fstdate)) + 2000 = year Then
-                    If Val(.Items(RowItem).item(fstdate + 1)) = Month Then
-                        If Val(.Items(RowItem).item(fstdate + 2)) = day Then
+                If Val(.Items(RowItem).item(YearCol)) + 2000 = year Then
+                    If Val(.Items(RowItem).item(YearCol + 1)) = Month Then
+                        If Val(.Items(RowItem).item(YearCol + 2)) = day Then
                             Exit For
                         ElseIf Not PreSortF Then
-                            If Val(.Items(RowItem).item(fstdate + 2)) > day Then
+                            If Val(.Items(RowItem).item(YearCol + 2)) > day Then
                                 iRow -= 1
                                 Exit For
                             End If
                         End If
                     ElseIf Not PreSortF Then
-                        If Val(.Items(RowItem).item(fstdate + 1)) > Month Then
+                        If Val(.Items(RowItem).item(YearCol + 1)) > Month Then
                             iRow -= 1
                             Exit For
                         End If
                     End If
                 ElseIf Not PreSortF Then
-                    If Val(.Items(RowItem).item(fstdate)) + 2000 > year Then
+                    If Val(.Items(RowItem).item(YearCol)) + 2000 > year Then
                         iRow -= 1
                         Exit For
                     End If
@@ -1665,8 +1661,8 @@ Partial Public Class MainWindow
         If AccLinkOnFlag = True Then
             With dGrid
                 ' ** アカウントリンク中にフォーカス位置が店名欄上にある場合
-                If Grid205.DG_GetDataX(col) = 6 Then
-                    ' Data item 6 is the shop column, which linked account rows skip.
+                If Grid205.DG_GetDataX(col) = ShopNm Then
+                    ' ShopNm is the shop column, which linked account rows skip.
                     If CheckAccRow(CShort(row)) <> 0 Then CheckShopSkip2 = 1
                 End If
             End With
@@ -1681,7 +1677,7 @@ Partial Public Class MainWindow
 
         With dGrid
             ' Trailing spaces are ignored. 1 and 2 mean the first or second account item name.
-            nm = RTrim(.Items(row).item(Grid205.DG_GetColNm(4)))
+            nm = RTrim(.Items(row).item(Grid205.DG_GetColNm(ItemNm)))
         End With
 
         If nm = ItemNameAcc(0) Then
@@ -1720,7 +1716,7 @@ Partial Public Class MainWindow
     ''' <returns>　0=正常 , -1=入力キャンセル, -2=入力不可, 1=編集継続</returns>
     Private Function GridEditStart(ByVal nRow As Integer, ByVal nCol As Integer, Optional ByVal CheckF As Boolean = True) As Int16
         Dim nItm As Integer
-        Dim Index As Int16
+        Dim Rtn As Int16
 
         If nCol < 0 Or nRow < 0 Then
             Return -2
@@ -1730,21 +1726,21 @@ Partial Public Class MainWindow
         If CheckF = True Then
             ' The previous cell's text is saved before moving. A non-zero result is passed
             ' back, and the new cell is not opened.
-            Index = CopyBoxToCell()
-            If Index <> 0 Then
-                Return Index
+            Rtn = CopyBoxToCell()
+            If Rtn <> 0 Then
+                Return Rtn
             End If
         End If
 
         ' ****** データ入力位置のチェック ******
-        Index = CsrPosCheck(nRow, nCol)
+        Rtn = CsrPosCheck(nRow, nCol)
         ' CsrPosCheck can change nRow and nCol through ByRef, and can load other data.
-        If Index = -1 Then
+        If Rtn = -1 Then
             RetNewLine(dGrid)
             Return 0
-        ElseIf Index = 1 Then
+        ElseIf Rtn = 1 Then
             Grid205.DG_ClearSelectedCell(dGrid)
-        ElseIf Index = -2 Then
+        ElseIf Rtn = -2 Then
             Return -1
         End If
 
@@ -1769,9 +1765,9 @@ Partial Public Class MainWindow
         End Select
 
         nItm = Grid205.DG_GetDataX(nCol)
-        ' Mode 1 turns the stored cell text into the form shown while editing. CopyBoxToCell
-        ' converts back with mode 0.
-        txtEdit.Text = CnvInData(CShort(nItm), txtEdit.Text, 1)
+        ' ToEdit turns the stored cell text into the form shown while editing. CopyBoxToCell
+        ' converts back with ToGrid.
+        txtEdit.Text = CnvInData(CShort(nItm), txtEdit.Text, ToEdit)
 
         ' *** テキストボックス内部のデータを選択状態にする ***
         txtEdit.SelectAll()
@@ -1788,16 +1784,15 @@ Partial Public Class MainWindow
         NonScrlF = False
 
         ' *** 入力補助の表示 ***
-        Select Case Grid205.DG_GetDataX(nCol) - 1
-            ' Data items are numbered from 1, so after subtracting 1, items 1-3 (the date)
-            ' open the calendar, items 4-6 the pick lists, and items 7-9 the number board.
-            Case 3, 4, 5    '*** 選択ボックス ***
+        Select Case Grid205.DG_GetDataX(nCol)
+            ' The date items open the calendar, the item, breakdown and shop items the pick
+            ' lists, and the money and balance items the number board.
+            Case ItemNm, BrkDnNm, ShopNm          '*** 選択ボックス ***
                 Return ListBoxOn(dGrid, nRow, nCol, False)
-            Case 0, 1, 2    '*** カレンダー表示 ***
+            Case YearNm, MonthNm, DayNm           '*** カレンダー表示 ***
                 Return CalendarOn(dGrid, dCalendar, nRow, nCol)
-            Case 6, 7, 8    '*** 数値ボード ***
-                Index = NumBoardOn(dGrid, nRow, nCol)
-                Return Index
+            Case InMoneyNm, OutMoneyNm, BlncNm    '*** 数値ボード ***
+                Return NumBoardOn(dGrid, nRow, nCol)
         End Select
         Return 0
 
@@ -1977,9 +1972,9 @@ Partial Public Class MainWindow
         Dim scTrans As ScaleTransform
 
         With Grid
-            cYear = 2000 + Val(.Items(nRow).item(Grid205.DG_GetColNm(1)))
-            cMonth = Val(.Items(nRow).item(Grid205.DG_GetColNm(2)))
-            cDay = Val(.Items(nRow).item(Grid205.DG_GetColNm(3)))
+            cYear = 2000 + Val(.Items(nRow).item(Grid205.DG_GetColNm(YearNm)))
+            cMonth = Val(.Items(nRow).item(Grid205.DG_GetColNm(MonthNm)))
+            cDay = Val(.Items(nRow).item(Grid205.DG_GetColNm(DayNm)))
 
             strD = Format(cYear, "") & Format(cMonth, "00") & Format(cDay, "00")
             ' Year cells hold an offset from 2000, so an empty row still gives year 2000 and
@@ -1990,9 +1985,9 @@ Partial Public Class MainWindow
                 ' ※　日付が未入力の場合
                 If Grid205.DG_GetDataY(nRow) > 1 Then
                     ' ※　前行の日付を使う
-                    cYear = 2000 + Val(.Items(nRow - 1).item(Grid205.DG_GetColNm(1)))
-                    cMonth = Val(.Items(nRow - 1).item(Grid205.DG_GetColNm(2)))
-                    cDay = Val(.Items(nRow - 1).item(Grid205.DG_GetColNm(3)))
+                    cYear = 2000 + Val(.Items(nRow - 1).item(Grid205.DG_GetColNm(YearNm)))
+                    cMonth = Val(.Items(nRow - 1).item(Grid205.DG_GetColNm(MonthNm)))
+                    cDay = Val(.Items(nRow - 1).item(Grid205.DG_GetColNm(DayNm)))
                     strD = Format(cYear, "") & Format(cMonth, "00") & Format(cDay, "00")
                 Else
                     ' ※　最初の入力データの場合は本日
@@ -2009,7 +2004,7 @@ Partial Public Class MainWindow
         End With
 
         ' *** カレンダー表示位置 ***
-        nCell = Grid205.DG_GetCellInfo(Grid, nRow, Grid205.DG_GetColNm(1))
+        nCell = Grid205.DG_GetCellInfo(Grid, nRow, Grid205.DG_GetColNm(YearNm))
         If IsNothing(nCell) Then Return -2
         ScaleMove = 1.6
         ' The calendar is drawn 1.6 times its size through RenderTransform, and ActualHeight
@@ -2070,7 +2065,7 @@ Partial Public Class MainWindow
     ''' </summary>
     ''' <param name="FocusFlag">TRUEの時　エディットボックスにフォーカススタート</param>
     Private Function ListBoxOn(ByRef DG As DataGrid, ByVal nRow As Integer, ByVal nCol As Integer, Optional ByVal FocusFlag As Boolean = False) As Int16
-        Dim MxIndex As Int16 = 0
+        Dim Rtn As Int16 = 0
         Dim Lbox As ListBox = Nothing
         Dim strMn As String
         Dim nm As Int16 = 0
@@ -2079,7 +2074,7 @@ Partial Public Class MainWindow
         Dim pos As Int16
 
         With DG
-            nm = Grid205.DG_GetColNm(7)
+            nm = Grid205.DG_GetColNm(InMoneyNm)
             sRow = nRow
             ' A non-zero income marks the line as income (InOutF 0) and a non-zero expense as
             ' expense (1). Neither means a new line.
@@ -2088,7 +2083,7 @@ Partial Public Class MainWindow
                 InOutF = 0
                 NewLineF = 0
             Else
-                nm = Grid205.DG_GetColNm(8)
+                nm = Grid205.DG_GetColNm(OutMoneyNm)
                 If Val(.Items(sRow).item(nm)) <> 0 Then
                     ' 出金額がある場合
                     InOutF = 1
@@ -2099,7 +2094,7 @@ Partial Public Class MainWindow
                 End If
             End If
 
-            If Grid205.DG_GetDataX(nCol) = 4 Then
+            If Grid205.DG_GetDataX(nCol) = ItemNm Then
                 ItemInF = True  ' 項目名選択開始
                 If NewLineF Then
                     ' On a new line, the item list opens on the expense side.
@@ -2109,7 +2104,7 @@ Partial Public Class MainWindow
             Else
                 ' Other list columns of a new line use the side remembered from its item name.
                 If NewLineF Then InOutF = NewLineInOutF
-                nm = Grid205.DG_GetColNm(4)
+                nm = Grid205.DG_GetColNm(ItemNm)
                 strMn = .Items(sRow).item(nm)
                 ' Brec 0 stands for no item found. GetTblInfo then returns -1, so no new entry
                 ' can be registered for the breakdown or shop lists.
@@ -2118,7 +2113,7 @@ Partial Public Class MainWindow
                 Else
                     Brec = SrchItemDt(strMn, CShort(InOutF))
                 End If
-                If Grid205.DG_GetDataX(nCol) = 5 Then
+                If Grid205.DG_GetDataX(nCol) = BrkDnNm Then
                     BoxFlag = 2
                     TableSetBrkDn(cboBrkDn, Brec, 1)
                 Else
@@ -2132,15 +2127,15 @@ Partial Public Class MainWindow
         ' matching entry.
         dt = txtEdit.Text   ' 編集中の文字列を記録
         SetComboBox(Lbox, BoxFlag)
-        MxIndex = SelBoxOn(Lbox, DG, dt, nRow, nCol)
-        If MxIndex = 0 Then
+        Rtn = SelBoxOn(Lbox, DG, dt, nRow, nCol)
+        If Rtn = 0 Then
             If ItemInF = True Then
                 System.Windows.Forms.Application.DoEvents()
             End If
             TbSelF = True
             pos = MenuSel
         End If
-        Return MxIndex
+        Return Rtn
     End Function
 
     ''' <summary>
@@ -2201,7 +2196,7 @@ Partial Public Class MainWindow
                 ' that typing replaces it.
                 If RTrim(dt) = "" Then
                     .SelectedIndex = 0
-                    txtEdit.Text = "（入力なし）"
+                    txtEdit.Text = NoDtIn
                     txtEdit.SelectAll()
                 Else
                     b = SrchTable(box, dt)
@@ -2230,13 +2225,13 @@ Partial Public Class MainWindow
     ''' 項目名ボックスの表示
     ''' </summary>
     Private Sub ItemDspSub(ByRef Grid As DataGrid, ByVal Mbox As ListBox, ByVal InOutF As Int16)
-        Dim txtlock(0 To 1) As String
+        Dim ItemBtnTxt(0 To 1) As String
         ' The two captions differ only in the last line, which names the side shown. Both are
         ' indexed by InOutF, so it must be 0 or 1 here.
-        txtlock(0) = "入金" & vbCrLf & "出金" & vbCrLf &
+        ItemBtnTxt(0) = "入金" & vbCrLf & "出金" & vbCrLf &
                     "切替" & vbCrLf & vbCrLf & vbCrLf &
                     vbCrLf & vbCrLf & " ←" & vbCrLf & "入金"
-        txtlock(1) = "入金" & vbCrLf & "出金" & vbCrLf &
+        ItemBtnTxt(1) = "入金" & vbCrLf & "出金" & vbCrLf &
                     "切替" & vbCrLf & vbCrLf & vbCrLf &
                     vbCrLf & vbCrLf & " ←" & vbCrLf & "出金"
 
@@ -2252,7 +2247,7 @@ Partial Public Class MainWindow
         Grid205.DG_SetControl(Grid, cmdItem, LeftX + txtWd, TopY, -1, txtHt)
 
         With cmdItem
-            .Content = txtlock(InOutF)
+            .Content = ItemBtnTxt(InOutF)
             .Visibility = Visibility.Visible
         End With
 
@@ -2367,23 +2362,23 @@ Partial Public Class MainWindow
     Public Function GetNextPos2(ByVal DG As DataGrid, ByRef nRow As Integer, ByRef nCol As Integer,
                                 ByVal Add As Integer, Optional ByVal RowFlag As Int16 = 0) As Int16
         Dim PosI As Int16 = 0
-        Dim colQ As Int32
+        Dim MxCol As Int32
         Dim rowQ As Int32
         Dim ChgF As Boolean
         With DG
-            ' colQ is the last editable column index, not counting the fixed right columns.
-            colQ = (.Columns.Count - 1) - Grid205.DG_FixedRightCols
+            ' MxCol is the last editable column index, not counting the fixed right columns.
+            MxCol = (.Columns.Count - 1) - Grid205.DG_FixedRightCols
             rowQ = .Items.Count - 1
             If Add > 0 Then
                 If RowFlag = 0 Then
                     ' ****  列移動の場合 **
-                    If colQ < nCol + Add Then
+                    If MxCol < nCol + Add Then
                         ' When nRow is not below NowDtQ - 1, the function returns 1 and the
                         ' caller moves to the input line.
                         If nRow < NowDtQ - 1 Then
                             nRow += 1
-                            ' The next row starts at the column of data item 3.
-                            nCol = Grid205.DG_GetColNm(3)
+                            ' The next row starts at the day column.
+                            nCol = Grid205.DG_GetColNm(DayNm)
                         Else
                             Return 1
                         End If
@@ -2395,7 +2390,7 @@ Partial Public Class MainWindow
                             nCol = nCol + 1
                         End If
                         ' Expense rows step over the income column.
-                        If Grid205.DG_GetDataX(nCol) = 7 Then
+                        If Grid205.DG_GetDataX(nCol) = InMoneyNm Then
                             ' 出金行の場合は入金額をスキップ
                             If InOutRowF = 1 Then
                                 nCol += 1
@@ -2403,19 +2398,19 @@ Partial Public Class MainWindow
                         End If
                         ' nCol - 1 is the income column. A non-zero income means the expense
                         ' column is skipped.
-                        If Grid205.DG_GetDataX(nCol) = 8 Then
+                        If Grid205.DG_GetDataX(nCol) = OutMoneyNm Then
                             ' 入金額が入力済みの場合は出金額をスキップ
                             If Val(RTrim(.Items(nRow).item(nCol - 1))) <> 0 Then
                                 nCol += 1
                             End If
                         End If
                         ' ※　カーソルが最大列を越えた場合
-                        If nCol >= Grid205.DG_GetColNm(9) Then
-                            ' Past the column of item 9, the move wraps to the next row, or
+                        If nCol >= Grid205.DG_GetColNm(BlncNm) Then
+                            ' At or past the balance column, the move wraps to the next row, or
                             ' returns 1 on the last row.
                             If nRow < NowDtQ - 1 Then
                                 nRow += 1
-                                nCol = Grid205.DG_GetColNm(3)
+                                nCol = Grid205.DG_GetColNm(DayNm)
                             Else
                                 Return 1
                             End If
@@ -2438,9 +2433,9 @@ Partial Public Class MainWindow
                         If nRow > Grid205.DG_FixedRows Then
                             nRow -= 1   ' 一行上がる
                             ' Wrapping backwards lands on the last editable column. With 1
-                            ' fixed left column, nCol 1 and Add -1, nCol becomes colQ -
+                            ' fixed left column, nCol 1 and Add -1, nCol becomes MxCol -
                             ' DG_FixedRightCols.
-                            nCol = colQ - (Grid205.DG_FixedLeftCols - (nCol + Add)) - Grid205.DG_FixedRightCols + 1
+                            nCol = MxCol - (Grid205.DG_FixedLeftCols - (nCol + Add)) - Grid205.DG_FixedRightCols + 1
                         Else
                             ' -1 at the first row tells the caller to stay in the current
                             ' cell.
@@ -2559,7 +2554,7 @@ Partial Public Class MainWindow
     ''' </summary>
     ''' <param name="flag">1 = 後, -1 = 前, 0 = 指定年月</param>
     Public Function ReReadIoData(ByVal flag As Int16, ByVal year As Int16, ByVal Month As Int16) As Int16
-        Dim wStr As String, Wstr1 As String, ScrlEF As Boolean
+        Dim wStr As String, Wstr1 As String, KpNonScrlF As Boolean
 
         ' The final return value is ChangeElvara's result. Callers use a non-negative value as
         ' the item index to scroll to.
@@ -2596,13 +2591,13 @@ Partial Public Class MainWindow
         Me.Cursor = System.Windows.Input.Cursors.Wait
         ' NonScrlF is saved and restored, so a caller that already set it still has it set
         ' after the load.
-        ScrlEF = NonScrlF
+        KpNonScrlF = NonScrlF
         NonScrlF = True
 
         ' ファイルからデータを取り出し
         ReReadIoData = ChangeElvara(flag, year, Month)
         System.Windows.Forms.Application.DoEvents()
-        NonScrlF = ScrlEF
+        NonScrlF = KpNonScrlF
         Me.Cursor = System.Windows.Input.Cursors.Arrow
 
     End Function
@@ -2617,7 +2612,7 @@ Partial Public Class MainWindow
         Dim tnt, tnm, ttd As Int32
         Dim nm As Int16
         With dGrid
-            nm = Grid205.DG_GetColNm(1)
+            nm = Grid205.DG_GetColNm(YearNm)
             ' CInt raises an error on an empty cell, so all three date cells of the row must
             ' hold numbers.
             tnt = CInt(.Items(row).item(nm)) + 2000
@@ -2717,7 +2712,7 @@ Partial Public Class MainWindow
         If NowDtQ = 0 Then Exit Sub  ' *** 入力データが空の場合 ***
 
         With Grid
-            Newcol = Grid205.DG_GetColNm(1)
+            Newcol = Grid205.DG_GetColNm(YearNm)
             NewRow = Grid205.DG_GetRowNm(NowDtQ + 1)
             ' 前行の日付をコピー
             For CopyCnt = 0 To 2
@@ -2755,8 +2750,8 @@ Partial Public Class MainWindow
         Grid205.DG_ClearSelectedCell(dGrid)
 
         NonScrlF = True
-        ' The current line restarts at the column of data item 3.
-        Dim newCol As Int16 = Grid205.DG_GetColNm(3)
+        ' The current line restarts at the day column.
+        Dim newCol As Int16 = Grid205.DG_GetColNm(DayNm)
         rtn = GridEditStart(NowInRow, newCol, True)
         If rtn < 0 Then
             GridEditEnd(False)
@@ -2882,16 +2877,16 @@ Partial Public Class MainWindow
             ScrlChg = e.VerticalChange
             Dim ScrlOft As Int32
             ScrlOft = e.VerticalOffset
-            Dim TopRow As Int32
+            Dim LstRow As Int32
 
-            TopRow = Grid205.DG_GetRowNm(NowDtQ)
-            ' TopRow is the last data row. Scrolling down past it either snaps back (all data
-            ' loaded, or the load declined) or loads later data.
-            If ScrlChg > 0 And ScrlOft > TopRow Then
+            LstRow = Grid205.DG_GetRowNm(NowDtQ)
+            ' Scrolling down past the last data row either snaps back (all data loaded, or the
+            ' load declined) or loads later data.
+            If ScrlChg > 0 And ScrlOft > LstRow Then
                 ' ※ 最下行を越えて下へスクロールした場合
                 If Math.Abs(DataPosF) = 2 Then
                     ' 全データ表示中
-                    .ScrollIntoView(.Items(TopRow))
+                    .ScrollIntoView(.Items(LstRow))
                 Else
                     MvLine = SelReRead(1)
                     If MvLine = 0 Then
@@ -2900,7 +2895,7 @@ Partial Public Class MainWindow
                             .ScrollIntoView(.Items(MvLine))
                         End If
                     Else
-                        .ScrollIntoView(.Items(TopRow))
+                        .ScrollIntoView(.Items(LstRow))
                     End If
                 End If
 
@@ -3007,7 +3002,7 @@ Partial Public Class MainWindow
     Private Function CopyBoxToCell() As Int16
         Dim rtNum As Int16
         Dim UpdtBc As String
-        Dim Bx2 As Int16
+        Dim ItNm As Int16
         Dim cellStr As String
         Dim svR As Int16 = -2
         Dim tbSel As Boolean
@@ -3053,7 +3048,7 @@ Partial Public Class MainWindow
         With dGrid
             tbSel = TbSelF
             If tbSel Then
-                Bx2 = Grid205.DG_GetDataX(NowInCol)
+                ItNm = Grid205.DG_GetDataX(NowInCol)
                 TblF = False
                 SetComboBox(Mbox, BoxFlag)
                 dt = txtEdit.Text
@@ -3064,7 +3059,7 @@ Partial Public Class MainWindow
                 If SrchTable(Mbox, dt) < 0 Then
                     ' *** 項目に存在しない場合は登録を確認 ***
                     If RTrim(dt) <> "" Then
-                        TblNo = GetTblInfo(CShort(InOutF), Bx2, Brec, TblNm, TblNam)
+                        TblNo = GetTblInfo(CShort(InOutF), ItNm, Brec, TblNm, TblNam)
                         If TblNo >= 0 Then
                             msg = "[" & RTrim(dt) & "]を" & TblNam & "に登録しますか？"
                             rtNum = frmMsg.MsgYesNo(msg, TblNam, Nothing, 0, 0, 0)
@@ -3084,14 +3079,14 @@ Partial Public Class MainWindow
                 UpdtBc = dt
                 ' The placeholder shown for an empty entry is stored as an empty cell and is
                 ' never learned.
-                If UpdtBc = "（入力なし）" Then
+                If UpdtBc = NoDtIn Then
                     UpdtBc = ""
                     TblF = False
                 End If
 
                 ' *** テーブル学習 ***
                 If TblF And IT.TbLearnF <> 0 And Mbox.SelectedIndex >= 0 Then
-                    If TblNam = "" Then TblNo = GetTblInfo(CShort(InOutF), Bx2, Brec, TblNm, TblNam)
+                    If TblNam = "" Then TblNo = GetTblInfo(CShort(InOutF), ItNm, Brec, TblNm, TblNam)
                     If TblNo >= 0 Then TblLearn(TblNo, TblNm, CStr(Mbox.Items(Mbox.SelectedIndex)))
                 End If
 
@@ -3140,7 +3135,7 @@ Partial Public Class MainWindow
                 Else
                     ' 元のデータに戻す
                     cellStr = .Items(NowInRow).item(NowInCol)
-                    txtEdit.Text = CnvInData(CShort(Grid205.DG_GetDataX(NowInCol)), cellStr, 1)
+                    txtEdit.Text = CnvInData(CShort(Grid205.DG_GetDataX(NowInCol)), cellStr, ToEdit)
                     UpdtBc = txtEdit.Text
                 End If
             End If
@@ -3149,9 +3144,9 @@ Partial Public Class MainWindow
 
             ' *** データグリッドにデータを書込む ***
             If rtNum = 0 Then
-                ' Only a result of 0 writes to the cell; mode 0 converts the box text to the
+                ' Only a result of 0 writes to the cell; ToGrid converts the box text to the
                 ' stored form.
-                .Items(NowInRow).item(NowInCol) = CnvInData(CShort(Grid205.DG_GetDataX(NowInCol)), UpdtBc, 0)
+                .Items(NowInRow).item(NowInCol) = CnvInData(CShort(Grid205.DG_GetDataX(NowInCol)), UpdtBc, ToGrid)
             End If
             If rtNum = -1 Then
                 svR = -1
@@ -3178,7 +3173,7 @@ Partial Public Class MainWindow
                 nm = 1
             End If
             GetTblInfo = 0
-        ElseIf ItNm = 5 Then
+        ElseIf ItNm = BrkDnNm Then
             ' *** 内訳項目選択時 ***
             TblNam = "内訳・備考"
 
@@ -3240,7 +3235,7 @@ Partial Public Class MainWindow
         ' Loading other data below can start another edit that calls back here. The static
         ' ExitF makes such an inner call return 0 at once.
         Static ExitF As Boolean
-        Dim i As Integer
+        Dim Blnc As Integer
         Dim Rtn As Int16
 
         ' *** 再入の防止 ***
@@ -3269,24 +3264,24 @@ Partial Public Class MainWindow
             ElseIf sRow = 1 Then
                 ' ****** 先頭行（残高行）の場合 ******
                 If DataPosF < 0 Then
-                    ' On the balance row with DataPosF below 0, only item 9, the balance, can
+                    ' On the balance row with DataPosF below 0, only the balance item (BlncNm) can
                     ' be changed.
-                    If Idcol = 9 Then
+                    If Idcol = BlncNm Then
                         ' *** 初期残高の変更 ***
                         If frmMsg.MsgYesNo("初期残高を変更してもよろしいですか ?", "初期残高 変更", Nothing, 0, 0, 0) = 0 Then
                             Do
-                                i = frmNumBd.NumBdInput("初期残高を入力して[Enter]", -1, -1, -1, -1)
+                                Blnc = frmNumBd.NumBdInput("初期残高を入力して[Enter]", -1, -1, -1, -1)
                                 ' -1 from NumBdInput ends the loop without a change.
-                                If i = -1 Then Exit Do
+                                If Blnc = -1 Then Exit Do
 
-                                ' Values outside 0 to 999,999,999 are refused and asked for
+                                ' Values outside 0 to MaxMoney are refused and asked for
                                 ' again.
-                                If i < 0 Or i > 999999999 Then
+                                If Blnc < 0 Or Blnc > MaxMoney Then
                                     frmMsg.MsgOK("入力内容が異常です", "初期残高入力", Nothing, 0, 0)
                                 Else
-                                    txtEdit.Text = Format(i, "")
+                                    txtEdit.Text = Format(Blnc, "")
                                     ' 初期残高の更新
-                                    SetFirstBlnc(dGrid, i)
+                                    SetFirstBlnc(dGrid, Blnc)
                                     System.Windows.Forms.Application.DoEvents()
                                     InDtChngF = True
                                     Exit Do
@@ -3346,17 +3341,17 @@ Partial Public Class MainWindow
     End Function
 
     Private Sub txtEdit_PreviewKeyDown(sender As System.Object, e As System.Windows.Input.KeyEventArgs) Handles txtEdit.PreviewKeyDown
-        Dim Rtn As Int16
+        Dim Add As Int16
         With dGrid
             Select Case e.Key
                 Case Key.Return
                     e.Handled = True
-                    Rtn = 1
+                    Add = 1
                     ' Enter moves forward one cell and Shift+Enter moves back one.
                     If e.KeyboardDevice.Modifiers = ModifierKeys.Shift Then
-                        Rtn = -1
+                        Add = -1
                     End If
-                    GridEditStartNext(Rtn)
+                    GridEditStartNext(Add)
                 Case Key.Cancel, Key.Escape
                     ' RetNewLine starts its edit with CheckF True, so the text in the box is
                     ' still copied into the cell before the cursor goes to the input line.
@@ -3446,7 +3441,7 @@ Partial Public Class MainWindow
         Select Case UbtnNo
 
             Case 2
-                MenuSel = 1600
+                MenuSel = MfilEnd
 
             Case 1
                 ' *** ファイル処理の選択 ***
@@ -3478,15 +3473,15 @@ Partial Public Class MainWindow
                         FocusStat(2)
                         Exit Sub
                     Case 2
-                        MenuSel = 1200                    ' 保管
+                        MenuSel = MfilSave                ' 保管
                     Case 3
-                        MenuSel = 1300                    ' 復帰
+                        MenuSel = MfilLoad                ' 復帰
                     Case 4
-                        MenuSel = 1400                    ' 開始日付変更
+                        MenuSel = MfilReStart             ' 開始日付変更
                 End Select
 
             Case 0
-                MenuSel = 5100
+                MenuSel = MhlpHelp
 
         End Select
 
@@ -3514,7 +3509,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub StringEdit()
-        Dim Menu As Object
+        Dim focusObj As Object
         Dim Mbar(2) As String
 
         Mbar(0) = "切り取り"
@@ -3523,17 +3518,17 @@ Partial Public Class MainWindow
 
         FocusStat(0)
 
-        Menu = FocusManager.GetFocusedElement(Me)
+        focusObj = FocusManager.GetFocusedElement(Me)
 
         frmSelect.CancelBtnText = ""
         Select Case frmSelect.SubMenu("     「 文字列 」の 作業選択", 0, 3, Mbar, HorizontalAlignment.Left)
             Case 0
-                BaseLib205.EditCut(Menu, 0)
+                BaseLib205.EditCut(focusObj, 0)
             Case 1
-                BaseLib205.EditCopy(Menu, 0)
+                BaseLib205.EditCopy(focusObj, 0)
             Case 2
                 ' *** 貼付け ***
-                BaseLib205.EditPaste(Menu, 0)
+                BaseLib205.EditPaste(focusObj, 0)
         End Select
         FocusStat(2)
     End Sub
@@ -3636,7 +3631,7 @@ Partial Public Class MainWindow
     ''' 選択ボックスのキー操作
     ''' </summary>
     Private Sub ComboKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
-        Dim bXY As Int16
+        Dim Add As Int16
 
         With dGrid
             Select Case e.Key
@@ -3645,11 +3640,11 @@ Partial Public Class MainWindow
                     ' The highlighted entry is copied to the box before committing.
                     ' Shift+Enter moves backwards.
                     SelectionChanged(sender, False)
-                    bXY = 1
+                    Add = 1
                     If e.KeyboardDevice.Modifiers = ModifierKeys.Shift Then
-                        bXY = -1
+                        Add = -1
                     End If
-                    GridEditStartNext(bXY)
+                    GridEditStartNext(Add)
                 Case Key.Cancel, Key.Escape
                     e.Handled = True
                     ' Escape restarts the current line at the day column.
@@ -3852,8 +3847,8 @@ Partial Public Class MainWindow
         Grid205.DG_ClearSelectedCell(dGrid)
 
         CLNDR.Visibility = Visibility.Hidden
-        ' After the date, editing moves on to the column of data item 4.
-        rtn = GridEditStart(NowInRow, Grid205.DG_GetColNm(4), True)
+        ' After the date, editing moves on to the item name column.
+        rtn = GridEditStart(NowInRow, Grid205.DG_GetColNm(ItemNm), True)
         If rtn < 0 Then
             GridEditEnd(False)
         ElseIf rtn = 1 Then
